@@ -457,7 +457,7 @@ Namespace Data
                     AppLogger.LogMsg(LogLevel.Debug, "CmdText: {0}", CmdText)
                 End If
             Else
-                AppLogger.LogMsg(LogLevel.Error, "{0} - Ex: {1}", Threading.Thread.CurrentThread.Name, Ex.Message)
+                AppLogger.LogMsg(LogLevel.Error, "{0} - Ex: {1}", System.Threading.Thread.CurrentThread.Name, Ex.Message)
             End If
         End Sub
 #End Region

@@ -13,6 +13,19 @@ Namespace Logger
         Warning = 3
         Information = 4
         Configuration = 5
+        ' The names the code uses, placed by severity: error kinds pass at the default level
+        ' (Info), trace kinds do not.
+        Fatal = Critical
+        ERR = [Error]
+        ErrMsg = [Error]
+        non_critical_error = Warning
+        Warn = Warning
+        Info = Information
+        Debug = 6
+        DebugMsg = Debug
+        Verbose = 7
+        CodeTrace = 8
+        Diagnostic = 9
     End Enum
 #End Region
 

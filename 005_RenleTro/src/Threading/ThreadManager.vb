@@ -21,8 +21,8 @@ Public MustInherit Class ThreadManager
 
     Public ReadOnly Property IsRunning() As Boolean
         Get
-            ' Stays True after the thread ends, because only Start assigns mThread.
-            Return (mThread Is Nothing = False)
+            ' False again once ThreadMain has ended.
+            Return (mThread Is Nothing = False) AndAlso mThread.IsAlive
         End Get
     End Property
 

@@ -173,13 +173,12 @@ Public Class BitSet
             mBits(i) = CByte(mBits(i) Xor &HFF)
         Next
 
-        Dim Mask As Byte = CByte(&HFF << (mNumBits Mod 8) And &HFF)
+        Dim Mask As Byte = CByte(((1 << (mNumBits Mod 8)) - 1) And &HFF)
         If Mask = 0 Then
             Mask = &HFF
-        Else : Mask = CByte(Mask - 1)
         End If
 
-        mBits(mBits.Length() - 1) = CByte(mBits(mBits.Length() - 1) Xor Mask)
+        mBits(mBits.Length() - 1) = CByte(mBits(mBits.Length() - 1) And Mask)
     End Sub
 
     Public Sub Flip(ByVal BitNum As Integer)
@@ -211,11 +210,9 @@ Public Class BitSet
             mBits(i) = &HFF
         Next
 
-        Dim Mask As Byte = CByte(&HFF << (mNumBits Mod 8) And &HFF)
+        Dim Mask As Byte = CByte(((1 << (mNumBits Mod 8)) - 1) And &HFF)
         If Mask = 0 Then
             Mask = &HFF
-        Else
-            mask = CByte(mask - 1)
         End If
 
         mBits(mBits.Length() - 1) = Mask

@@ -5,6 +5,18 @@ Namespace Windows.Forms
 ''' Helps you validate the contents of textboxes automatically. It will give visual feedback when validation fails and if all controls are valid then your submit/OK button handler subroutine will continue executing.
 ''' </summary>
 Public Class FormValidator
+    ''' <summary>A whole UInt32 (0 to 4294967295, leading zeros allowed), so the conversions it gates never overflow.</summary>
+    Private Const REGEX_UINT32 As String = "^0*(\d{1,9}|[1-3]\d{9}|4[01]\d{8}|42[0-8]\d{7}|429[0-3]\d{6}|4294[0-8]\d{5}|42949[0-5]\d{4}|429496[0-6]\d{3}|4294967[01]\d{2}|42949672[0-8]\d|429496729[0-5])$"
+    ''' <summary>The leading zeros of each address group, keeping the group's last digit.</summary>
+    Private Const REGEX_HEX_LEAD0S As String = "(?<=^|[.:])0+(?=[0-9A-Fa-f])"
+    Private Const REGEX_IPV4 As String = "(?:(?:25[0-5]|2[0-4]\d|1\d\d|[1-9]?\d)\.){3}(?:25[0-5]|2[0-4]\d|1\d\d|[1-9]?\d)"
+    Private Const REGEX_HEX4 As String = "[0-9A-Fa-f]{1,4}"
+    ''' <summary>A whole IPv4 or IPv6 address (full, "::"-compressed or with an IPv4 tail).</summary>
+    Private Const REGEX_IPADDRESS As String = "^(?:" & REGEX_IPV4 & _
+        "|(?:" & REGEX_HEX4 & ":){7}" & REGEX_HEX4 & _
+        "|(?:" & REGEX_HEX4 & ":){6}" & REGEX_IPV4 & _
+        "|(?:(?:" & REGEX_HEX4 & ":){0,6}" & REGEX_HEX4 & ")?::(?:(?:" & REGEX_HEX4 & ":){0,6}" & REGEX_HEX4 & ")?" & _
+        "|(?:(?:" & REGEX_HEX4 & ":){0,4}" & REGEX_HEX4 & ")?::(?:" & REGEX_HEX4 & ":){0,4}" & REGEX_IPV4 & ")$"
     ''' <summary>The color that textboxes and comboboxes with invalid contents will show</summary>
     Public Shared ReadOnly InvalidBackColor As Color = Color.LightPink
     ''' <summary>Tracks a list of objects instantiated from one of our descendents to track each control and handle updates.</summary>
