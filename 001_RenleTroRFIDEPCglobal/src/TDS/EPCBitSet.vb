@@ -156,12 +156,12 @@ Public Class EPCBitSet
     Get
       Dim lcl_NumBitsSet As Int32 = 0
 
-      For lcl_iter As Int32 = mBitData.Length - 1 To 0 Step -1
-        lcl_NumBitsSet = NumberOfBits(mBitData(lcl_iter))
+      For lcl_iter As Int32 = mBitData.Length - 2 To 0 Step -1
+        lcl_NumBitsSet += NumberOfBits(mBitData(lcl_iter))
 
       Next
 
-      lcl_NumBitsSet = NumberOfBits(CType(mBitData(0) And mLastWordMask, UInt16))
+      lcl_NumBitsSet += NumberOfBits(CType(mBitData(mBitData.Length - 1) And mLastWordMask, UInt16))
 
       Return lcl_NumBitsSet
     End Get
@@ -329,7 +329,7 @@ Public Class EPCBitSet
 
     Next
 
-    mBitData(0) = CType(mBitData(0) Xor mLastWordMask, UInt16)
+    mBitData(mBitData.Length - 1) = CType(mBitData(mBitData.Length - 1) And mLastWordMask, UInt16)
   End Sub
 
   ''' <summary>Flip -- toggle the state of the specified bit in the set.</summary>
@@ -385,7 +385,7 @@ Public Class EPCBitSet
 
     Next
 
-    mBitData(0) = mLastWordMask
+    mBitData(mBitData.Length - 1) = mLastWordMask
   End Sub
 
   ''' <summary>Set the specified bit in the bit set to <b>True</b>.</summary>
@@ -666,11 +666,11 @@ Public Class EPCBitSet
   ''' least significant bit of the set, and so forth.</remarks>
   Public Shared Function ParseBinary(ByVal BinaryString As String) As EPCBitSet
 
-    ' The pattern requires a 0b or 0B prefix followed by at least one binary digit; any other text
-    ' throws.
-    If Regex.IsMatch(BinaryString, "^(0[Bb])[01]+$") = False Then
+    ' An optional 0b or 0B prefix, then at least one binary digit; any other text throws.
+    If Regex.IsMatch(BinaryString, "^(0[Bb])?[01]+$") = False Then
       Throw New ArgumentException("Invalid binary string: " & BinaryString)
     End If
+    BinaryString = Regex.Replace(BinaryString, "^0[Bb]", "")
 
     Dim lcl_NumBits As Int32 = BinaryString.Length
     Dim lcl_NumWords As Int32 = (lcl_NumBits + 15) \ 16
@@ -697,11 +697,11 @@ Public Class EPCBitSet
   ''' and so forth.</remarks>
   Public Shared Function ParseHex(ByVal HexString As String) As EPCBitSet
 
-    ' The pattern requires a 0x or 0X prefix followed by at least one hexadecimal digit; any other
-    ' text throws.
-    If Regex.IsMatch(HexString, "^(0[Xx])[0-9A-Fa-f]+$") = False Then
+    ' An optional 0x or 0X prefix, then at least one hexadecimal digit; any other text throws.
+    If Regex.IsMatch(HexString, "^(0[Xx])?[0-9A-Fa-f]+$") = False Then
       Throw New ArgumentException("Invalid hexadecimal string: " & HexString)
     End If
+    HexString = Regex.Replace(HexString, "^0[Xx]", "")
 
     Dim lcl_NumBits As Int32 = HexString.Length * 4
     Dim lcl_NumWords As Int32 = (lcl_NumBits + 15) \ 16
@@ -777,7 +777,7 @@ Public Class EPCBitSet
       Return -1
     End If
 
-    For lcl_iter As Int32 = v1.mBitData.Length - 1 To 0 Step -1
+    For lcl_iter As Int32 = 0 To v1.mBitData.Length - 1
       If v1.mBitData(lcl_iter) > v2.mBitData(lcl_iter) Then
         Return 1
       End If

@@ -100,7 +100,7 @@ Public Class EPCEncoding
     Public Overrides Function GetHexStringFull() As String
         ' The PC comes first, ahead of the separator, so this string carries the PC that
         ' GetHexString leaves out.
-        Return ProtocolControl.ToString("X") + EPCDataSeparator + mBitSet.GetHexString
+        Return ProtocolControl.ToString("X4") + EPCDataSeparator + mBitSet.GetHexString
     End Function
 
     Public Function GetRawUriString() As String
@@ -108,7 +108,7 @@ Public Class EPCEncoding
         ' The AFI segment is written only for non-EPCglobal tags. This gives the bits/AFI/data
         ' layout that ParseRawUri reads back through the non-EPC pattern.
         If Not IsEPCglobal Then
-            afiStr = Functions.LEGACY_AFI_URI_PREFIX + AFI.ToString("X") + LENGTH_SEPARATOR
+            afiStr = Functions.LEGACY_AFI_URI_PREFIX + AFI.ToString("X2") + LENGTH_SEPARATOR
         End If
         Dim bodystr As String = afiStr + Functions.LEGACY_DATA_URI_PREFIX + mBitSet.GetHexString
         Dim wholestr As String = UriRawPrefix + NumBits.ToString + LENGTH_SEPARATOR + bodystr
@@ -171,11 +171,11 @@ Public Class EPCEncoding
         If Regex.IsMatch(Uri, UriRawRegexPatternEPC) Then
             'Split at LENGTH_SEPARATOR
             Dim parts() As String = Uri.Split(LENGTH_SEPARATOR_ARRAY)
-            Dim numBitsAndHexString() As String = parts(1).Split(EPC_DATA_SEPARATOR_ARRAY)
+            Dim numBitsAndHexString() As String = parts(3).Split(EPC_DATA_SEPARATOR_ARRAY)
             'Ensure correct bit count
             Dim bitCount As Integer = Integer.Parse(numBitsAndHexString(0))
             'Get EPC Binary data from hex string
-            Dim bs As EPCBitSet = EPCBitSet.ParseHex(numBitsAndHexString(1).Substring(2))
+            Dim bs As EPCBitSet = EPCBitSet.ParseHex(numBitsAndHexString(1).Substring(Functions.LEGACY_DATA_URI_PREFIX.Length))
             ' The PC is built from the hex word count, with the toggle bit clear and AFI 0. If the
             ' given bit count needs a different word count, the constructor throws
             ' ArgumentException rather than EPCUriInvalidException.
@@ -186,7 +186,7 @@ Public Class EPCEncoding
         ElseIf Regex.IsMatch(Uri, UriRawRegexPatternNonEPC) Then
             'Split into major parts
             Dim parts2() As String = Uri.Split(LENGTH_SEPARATOR_ARRAY)
-            Dim afiNumBitsNHexstr() As String = parts2(1).Split(EPC_DATA_SEPARATOR_ARRAY)
+            Dim afiNumBitsNHexstr() As String = parts2(3).Split(EPC_DATA_SEPARATOR_ARRAY)
             'Ensure correct bit count
             Dim bitCount As Integer = Integer.Parse(afiNumBitsNHexstr(0))
             'Get EPC Binary data from hex string
@@ -254,8 +254,8 @@ Public Class EPCEncoding
 
         'Perform acutal initialization
         InitEPCMemory(Gen2PC, EPCData)
-        'Import and look for trailing garbage
-        mBitSet = New EPCBitSet(NumBits, mEPCData, True)
+        'Share the words, so the field setters reach GetEPCData and GetFullData
+        mBitSet = New EPCBitSet(NumBits, mEPCData, False)
 
     End Sub
 

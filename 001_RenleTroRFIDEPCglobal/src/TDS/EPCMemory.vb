@@ -279,7 +279,7 @@ Public Class EPCMemory
         End Get
     End Property
     Public Function GetEPCDataAsBytes() As Byte()
-        Dim w As New ByteWriter()
+        Dim w As New ByteWriter(False)
         w.Write(Me.GetEPCData())
         Return w.Data
     End Function
@@ -291,7 +291,7 @@ Public Class EPCMemory
     ''' </summary>
     ''' <returns>the new Byte() instance of data</returns>
     Public Function GetFullDataAsBytes() As Byte()
-        Dim w As New ByteWriter()
+        Dim w As New ByteWriter(False)
         w.Write(Me.mProtocolControl)
         w.Write(Me.mEPCData)
         Return w.Data

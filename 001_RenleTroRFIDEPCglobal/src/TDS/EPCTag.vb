@@ -232,14 +232,6 @@ Namespace TDS
                 Throw New ArgumentException(errMsg, "Gen2PC")
             End If
 
-            'All TDS tags have to return 0b111 for the AFI.  No exceptions.
-            Dim TestAFI As Byte = Functions.GetAFIFromPC(Gen2PC)
-            If (TestAFI <> &HE0) Then
-                Dim errMsg As String
-                errMsg = String.Format("Bad PC passed to GS1 tag. AFI (application fa-millionth identifier) should be {2}; PC is {0:X4} ({1:X4} inferred) ", Gen2PC, TestAFI, CByte(&HE0))
-                Throw New ArgumentException(errMsg, "Gen2PC")
-            End If
-
             Me.InitEPCEncoding(NumBits, Gen2PC, EPCData)
 
             Dim NumWords As Integer = Functions.GetNumWordsFromPC(Gen2PC)

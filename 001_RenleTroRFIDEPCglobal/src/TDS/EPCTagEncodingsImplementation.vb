@@ -144,7 +144,7 @@ Namespace TDS
 
             ' After splitting on ":", index 4 is the fifth segment, which holds the dot-separated
             ' field values.
-            If Match(Uri, UriEPCTagEncodingRegexPattern).Success Then
+            If Regex.Match(Uri, UriEPCTagEncodingRegexPattern).Success Then
 
 #Region " Parse URN Fields "
                 ' Parse Uri into its component parts
@@ -477,7 +477,7 @@ Namespace TDS
         Public Shared Overloads Function ParseEPCTagUri(ByVal Uri As String) As EPCTag
             ' Reference: TDS v1.3.1, pages 52-53
 
-            If Match(Uri, UriEPCTagEncodingRegexPattern).Success Then
+            If Regex.Match(Uri, UriEPCTagEncodingRegexPattern).Success Then
 
 #Region " Parse URN Fields "
                 ' Parse Uri into its component parts
@@ -836,7 +836,7 @@ Namespace TDS
         Public Shared Overloads Function ParseEPCTagUri(ByVal Uri As String) As EPCTag
             ' Reference: TDS v 1.3.1, pages 39-40
 
-            If Match(Uri, UriEPCTagEncodingRegexPattern).Success Then
+            If Regex.Match(Uri, UriEPCTagEncodingRegexPattern).Success Then
 
 #Region " Parse URN Fields "
                 ' Parse Uri into its component parts

@@ -164,9 +164,9 @@ Namespace TDS
             End If
 
             If Regex.IsMatch(Uri, Patterns.ENCODING_SCHEME_SECTION_PATTERN) Then
-                ' The second colon-separated field is compared against each class's UriScheme.
-                ' Reading element 1 relies on the section pattern having matched first.
-                Dim Scheme As String = Uri.Split(":"c)(1)
+                ' The fourth colon-separated field (urn:epc:tag:TYPE) is compared against each
+                ' class's UriScheme. Reading element 3 relies on the section pattern having matched first.
+                Dim Scheme As String = Uri.Split(":"c)(3)
                 Select Case Scheme
                     Case GDTI96.UriScheme
                         Return GDTI96.ParseEPCTagUri(Uri)

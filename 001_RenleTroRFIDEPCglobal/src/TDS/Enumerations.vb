@@ -171,12 +171,11 @@ Namespace TDS
             ' the UInt16 shift keeps only the low 5 bits, so 6 words gives &H3000 and 32 words
             ' gives 0.
             Dim NumWordsField As UInt16 = CType(NumWords, UInt16) << 11 'length
-            ' Bit 10 is set only when NSIToggleBit is True.
-            Dim NSIField As UInt16 = CType(IIf(NSIToggleBit, 1, 0), UInt16) << 10 'NSI Toggle bit (= UMI or XPC and W1 Inc bit
-            ' AFI lands at bit 6 and up only when NSIToggleBit is True, and is forced to 0
-            ' otherwise. For 6 words, True and AFI 1, the result is &H3000 Or &H400 Or &H40 =
-            ' &H3440.
-            AFIField = CType(IIf(NSIToggleBit, AFI, 0), UInt16) << 6
+            ' Bit 8 (Gen2's numbering-system toggle) is set only when NSIToggleBit is True.
+            Dim NSIField As UInt16 = CType(IIf(NSIToggleBit, 1, 0), UInt16) << 8 'NSI Toggle bit
+            ' AFI fills bits 7-0 only when NSIToggleBit is True, and is forced to 0 otherwise. For
+            ' 6 words, True and AFI 8, the result is &H3000 Or &H100 Or &H08 = &H3108.
+            AFIField = CType(IIf(NSIToggleBit, AFI, 0), UInt16)
             Return CType(NumWordsField, UInt16) Or UMIandXChipValidInd Or XPCChipValidInd Or NSIField Or AFIField
 
         End Function
@@ -197,14 +196,29 @@ Namespace TDS
         End Function
 
         Public Function GetNSIToggleBitFromPC(ByVal PC As UInt16) As Boolean
-            ' Bit 10, the same bit EncodeProtocolControl sets from NSIToggleBit.
+            ' Bit 8, the same bit EncodeProtocolControl sets from NSIToggleBit.
             ' NonEPCTagFactory.Create requires it to be set.
-            Return CType(CType(PC >> 10, UInt16) And 1, Integer) = 1
+            Return CType(CType(PC >> 8, UInt16) And 1, Integer) = 1
         End Function
 
         Public Function GetAFIFromPC(ByVal PC As UInt16) As Byte
-            Return CType(PC And (31 << 6), Byte)
+            Return CType(PC And &HFF, Byte)
         End Function
+
+        Public Const BITS_PER_WORD As Integer = Constants.NumBitsPerWord
+        ''' <summary>Between the PC and the EPC words in a full hex string (HexRegexPatternLong).</summary>
+        Public Const DefaultEPCDataSeparator As String = "."
+        Public Const EPCDataSeparator As String = DefaultEPCDataSeparator
+        ''' <summary>Raw URI "urn:epc:raw:BITS.xAFI.xDATA": the bit count follows the last colon,
+        ''' then the dot-separated fields, each hex field after its "x".</summary>
+        Public Const LENGTH_SEPARATOR As String = "."
+        Public ReadOnly LENGTH_SEPARATOR_ARRAY As Char() = {":"c}
+        Public ReadOnly EPC_DATA_SEPARATOR_ARRAY As Char() = {"."c}
+        Public Const LEGACY_AFI_URI_PREFIX As String = "x"
+        Public Const LEGACY_DATA_URI_PREFIX As String = "x"
+        ''' <summary>The PC bits that compare: UMI (10), the toggle (8) and the AFI (7-0).</summary>
+        Public Const PCUMINSIToggleAFIMask As UInt16 = &H5FF
+        Public Const ReturnValueEquals As Integer = 0
 
     End Module
 #End Region

@@ -35,7 +35,7 @@ Namespace TDS
         ''' <include file='docs.xml' path='doc/classes/class[@name="TDS.NonEPCTagFactory"]/function[@name="Create"][1]/*'/>
         Public Overloads Shared Function Create(ByVal Gen2PC As UInt16, ByVal EPCData() As UInt16) As NonEPCTag
             'We shouldn't be creating an EPC which has more bits than the length specified in its PC
-            Return Create(Nothing, Gen2PC, EPCData)
+            Return Create(-1, Gen2PC, EPCData)
         End Function
 
         ''' <summary>
