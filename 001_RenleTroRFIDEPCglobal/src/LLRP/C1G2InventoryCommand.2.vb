@@ -26,7 +26,7 @@ Namespace LLRP
         ''' <summary>
         ''' The fields are filled from br through ParseFrom rather than assigned here.
         ''' </summary>
-        Protected Friend Sub New(ByVal br As IO.BinaryReader)
+        Protected Friend Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
 
@@ -48,7 +48,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As System.UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As System.UInt16)
             Dim m As Byte = br.ReadByte()
             ' This mirrors EncodeDataInto. The low four bits of the byte are ignored, so a nonzero
             ' value there is dropped without error.
@@ -56,7 +56,7 @@ Namespace LLRP
             S = CType(CByte((m >> 4) And &H3), C1G2TagInventoryStateAwareS)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             Dim m As Byte = 0
             m = CByte(m Or CByte((CType(I, Byte) And &H3) << 6))
             m = CByte(m Or CByte((CType(S, Byte) And &H3) << 4))
@@ -85,7 +85,7 @@ Namespace LLRP
         ''' Subclasses that decode from a stream pass br here so ParseFrom runs before their own
         ''' constructor body.
         ''' </summary>
-        Protected Sub New(ByVal br As IO.BinaryReader)
+        Protected Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
     End Class
@@ -108,7 +108,7 @@ Namespace LLRP
             SubParameters = New List(Of Parameter)
         End Sub
 
-        Protected Friend Sub New(ByVal br As IO.BinaryReader)
+        Protected Friend Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
 #End Region
@@ -132,15 +132,15 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As IO.BinaryReader, ByVal DataSize As UShort)
-            Dim startLoc As Long = br.BaseStream.Position
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UShort)
+            Dim startLoc As Long = br.Position
             ' Nothing is read between taking startLoc and this line, so len always equals DataSize
             ' and the whole payload is parsed as sub-parameters.
-            Dim len As UInt16 = CType(DataSize - CType(br.BaseStream.Position - startLoc, UInt16), UInt16)
+            Dim len As UInt16 = CType(DataSize - CType(br.Position - startLoc, UInt16), UInt16)
             SubParameters = ParameterFactory.ParseAll(br, len)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(SubParameters)
         End Sub
 #End Region
@@ -194,7 +194,7 @@ Namespace LLRP
             Me.TagData = TagData
         End Sub
 
-        Protected Friend Sub New(ByVal br As IO.BinaryReader)
+        Protected Friend Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
 #End Region
@@ -220,19 +220,19 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim m As Byte = br.ReadByte()
             ' The memory bank takes the top two bits of the flag byte. Match is a single bit
             ' tested through Misc.TestBit.
             MemoryBank = CType(CByte((m >> 6) And &H3), C1G2MemoryBank)
-            Match = Misc.TestBit(CInt(m), 5)
+            Match = Misc.TestBit(m, 5)
             Reserved = CType(CByte((m >> 4) And &H3), Byte)
             Pointer = br.ReadUInt16()
             TagMask = br.ReadBitVector()
             TagData = br.ReadBitVector()
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             Dim m As Byte = 0
             ' The flag byte, Pointer, TagMask and TagData are written in the same order
             ' ParseDataFrom reads them. Reordering either side breaks both directions.
@@ -275,7 +275,7 @@ Namespace LLRP
         ''' Subclasses that decode from a stream pass br here so ParseFrom runs before their own
         ''' constructor body.
         ''' </summary>
-        Protected Sub New(ByVal br As IO.BinaryReader)
+        Protected Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
     End Class
@@ -314,7 +314,7 @@ Namespace LLRP
             Me.WordCount = WordCount
         End Sub
 
-        Protected Friend Sub New(ByVal br As IO.BinaryReader)
+        Protected Friend Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
 #End Region
@@ -342,7 +342,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Me.OpSpecID = br.ReadUInt16()
             Me.AccessPassword = br.ReadUInt32()
             Dim m As Byte = br.ReadByte()
@@ -354,7 +354,7 @@ Namespace LLRP
             Me.WordCount = br.ReadUInt16()
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Me.OpSpecID)
             bw.Write(Me.AccessPassword)
             Dim m As Byte = 0
@@ -418,7 +418,7 @@ Namespace LLRP
             Me.WriteData = WriteData
         End Sub
 
-        Protected Friend Sub New(ByVal br As IO.BinaryReader)
+        Protected Friend Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
 #End Region
@@ -444,7 +444,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Me.OpSpecID = br.ReadUInt16()
             Me.AccessPassword = br.ReadUInt32()
             Dim m As Byte = br.ReadByte()
@@ -456,7 +456,7 @@ Namespace LLRP
             Me.WriteData = br.ReadListOfUInt16()
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Me.OpSpecID)
             bw.Write(Me.AccessPassword)
             Dim m As Byte = 0
@@ -474,7 +474,7 @@ Namespace LLRP
             Misc.WriteFieldTo(xw, "AccessPassword", Me.AccessPassword)
             Misc.WriteFieldTo(xw, "MemoryBank", CType(MemoryBank, Byte))
             Misc.WriteFieldTo(xw, "WordPointer", Me.WordPointer)
-            Misc.WriteFieldTo(xw, "WriteData", Me.WriteData, Types.WordPointers2)
+            Misc.WriteFieldTo(xw, "WriteData", Me.WriteData, "X4")
         End Sub
 #End Region
 
@@ -505,7 +505,7 @@ Namespace LLRP
             Me.KillPassword = KillPassword
         End Sub
 
-        Protected Friend Sub New(ByVal br As IO.BinaryReader)
+        Protected Friend Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
 #End Region
@@ -530,12 +530,12 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Me.OpSpecID = br.ReadUInt16()
             Me.KillPassword = br.ReadUInt32()
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Me.OpSpecID)
             bw.Write(Me.KillPassword)
         End Sub
@@ -577,7 +577,7 @@ Namespace LLRP
             Me.AccessPassword = AccessPassword
         End Sub
 
-        Protected Friend Sub New(ByVal br As IO.BinaryReader)
+        Protected Friend Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
 #End Region
@@ -603,18 +603,18 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As IO.BinaryReader, ByVal DataSize As UInt16)
-            Dim startLoc As Long = br.BaseStream.Position
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
+            Dim startLoc As Long = br.Position
             Me.OpSpecID = br.ReadUInt16()
             Me.AccessPassword = br.ReadUInt32()
             ' startLoc is taken before OpSpecID and AccessPassword are read, so len is DataSize
             ' minus those 6 fixed bytes. For example, a DataSize of 20 leaves 14 bytes, and all of
             ' them go to ParseAll as sub-parameters.
-            Dim len As UInt16 = CType(DataSize - CType(br.BaseStream.Position - startLoc, UInt16), UInt16)
+            Dim len As UInt16 = CType(DataSize - CType(br.Position - startLoc, UInt16), UInt16)
             SubParameters = ParameterFactory.ParseAll(br, len)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Me.OpSpecID)
             bw.Write(Me.AccessPassword)
             bw.Write(Me.SubParameters)
@@ -657,7 +657,7 @@ Namespace LLRP
             Me.DataField = DataField
         End Sub
 
-        Protected Friend Sub New(ByVal br As IO.BinaryReader)
+        Protected Friend Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
 #End Region
@@ -682,14 +682,14 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             ' The bytes are cast straight to the enums with no range check, so an undefined byte
             ' value survives as an unnamed enum value.
             Me.Privilege = CType(br.ReadByte(), C1G2LockPrivilege)
             Me.DataField = CType(br.ReadByte(), C1G2LockDataField)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(CType(Me.Privilege, Byte))
             bw.Write(CType(Me.DataField, Byte))
         End Sub
@@ -737,7 +737,7 @@ Namespace LLRP
             Me.WordCount = WordCount
         End Sub
 
-        Protected Friend Sub New(ByVal br As IO.BinaryReader)
+        Protected Friend Sub New(ByVal br As BinaryReader)
             ParseFrom(br)
         End Sub
 #End Region
@@ -763,7 +763,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Me.OpSpecID = br.ReadUInt16()
             Me.AccessPassword = br.ReadUInt32()
             Dim m As Byte = br.ReadByte()
@@ -775,7 +775,7 @@ Namespace LLRP
             Me.WordCount = br.ReadUInt16()
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Me.OpSpecID)
             bw.Write(Me.AccessPassword)
             Dim m As Byte = 0

@@ -80,8 +80,9 @@ Namespace LLRP
 #Region "Parsing"
 		Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
 			Dim b As Byte = br.ReadByte
-			' MemoryBank is bits 4-5 and Reserved is bits 2-3. Bits 0-1 and 6-7 are ignored.
-			Me.MemoryBank = CType(((b >> 4) _
+			' MemoryBank is bits 7-6, as in C1G2TargetTag, and Reserved is bits 3-2. Bits 5-4 and
+			' 1-0 are ignored.
+			Me.MemoryBank = CType(((b >> 6) _
 							And &H3), C1G2MemoryBank)
 			Me.Reserved = CType(((b >> 2) _
 							And &H3), Byte)
@@ -95,12 +96,12 @@ Namespace LLRP
 #End Region
 #Region "Encoding"
 		Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
-			' Both fields are masked, so a MemoryBank of 5 is written as 1. Bits outside 2-5 stay
-			' zero.
+			' Both fields are masked, so a MemoryBank of 5 is written as 1. Bits other than 7-6 and
+			' 3-2 stay zero.
 			Dim b As Byte = 0
 			b = CType((b _
 						Or ((CType(Me.MemoryBank, Byte) _
-								And &H3) << 4)), Byte)
+								And &H3) << 6)), Byte)
 			b = CType((b _
 						Or ((Me.Reserved _
 								And &H3) << 2)), Byte)

@@ -34,7 +34,7 @@ Public Class LLRPComm
 #Region " Private Data Memebers "
 
     Protected mRdr As New Protocol
-    Protected mConnectionStatus As ConnectionAttemptStatusType = ConnectionAttemptStatusType.Other_Failure
+    Protected mConnectionStatus As ConnectionAttemptStatusType = ConnectionAttemptStatusType.Failed_Reason_Other_Than_A_Connection_Already_Exists
 
     Private _ipAddress As String
     ''' <summary>
@@ -46,7 +46,7 @@ Public Class LLRPComm
     ''' </summary>
     Private mRxQueue As New BlockingQueue(Of Message)(5)
 
-    Private mSocketConnectHold As Threading.ManualResetEvent
+    Private mSocketConnectHold As System.Threading.ManualResetEvent
     Private mNextMsgID As UInteger
     Private mLastLLRPStatus As LLRPStatus
     Private mErrMsg As ERROR_MESSAGE
@@ -59,7 +59,7 @@ Public Class LLRPComm
         mRdr = New Protocol
         AddHandler mRdr.OnMsgReceived, AddressOf OnMsgReceived
         mNextMsgID = Protocol.MsgIdMin
-        mSocketConnectHold = New Threading.ManualResetEvent(False)
+        mSocketConnectHold = New System.Threading.ManualResetEvent(False)
     End Sub
 
     Public Property IPAddress As String
@@ -103,14 +103,14 @@ Public Class LLRPComm
         '-- We do not support connection status, since the binary type provides this, or 
         '   the stream serializer.
         If mRdr.IsConnected Then
-            Threading.Thread.Sleep(200)
+            System.Threading.Thread.Sleep(200)
         End If
     End Sub
 
     Public Sub ConnectSerial(PortName As String, BaudRate As Integer)
         mRdr.ConnectSerial(PortName, BaudRate, Parity.None, 8, StopBits.One)
         If mRdr.IsConnected Then
-            Threading.Thread.Sleep(200)
+            System.Threading.Thread.Sleep(200)
         End If
     End Sub
 
@@ -121,7 +121,7 @@ Public Class LLRPComm
     Public Sub Connect(IPAddress As String, Port As Integer)
         mRdr.ConnectEthernet(IPAddress, Port)
         If mRdr.IsConnected Then
-            Threading.Thread.Sleep(200)
+            System.Threading.Thread.Sleep(200)
         End If
     End Sub
 
@@ -129,7 +129,7 @@ Public Class LLRPComm
         Try
             ' This resets the status first, so a Success left over from an earlier connection
             ' cannot be read as this attempt's result.
-            mConnectionStatus = ConnectionAttemptStatusType.Other_Failure
+            mConnectionStatus = ConnectionAttemptStatusType.Failed_Reason_Other_Than_A_Connection_Already_Exists
             '-- Serial connection is a point to point. So connect, then wait for all messages to be flushed.
             ConnectSerial(PortName, BaudRate)
             Dim bSerialConnectionSuccess As Boolean = True
@@ -158,7 +158,7 @@ Public Class LLRPComm
         Try
             ' This resets the status first, so a Success left over from an earlier connection
             ' cannot be read as this attempt's result.
-            mConnectionStatus = ConnectionAttemptStatusType.Other_Failure
+            mConnectionStatus = ConnectionAttemptStatusType.Failed_Reason_Other_Than_A_Connection_Already_Exists
             Connect(IPAddress, Port)
             '-- With ethernet and TCP, we should connect assume we are connected.
             If WaitForSocketConnectionStatus(mConnectionStatus) Then
@@ -220,7 +220,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of GET_SUPPORTED_VERSION_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            If Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success Then
+            If Rsp.LLRPStatus.StatusCode = StatusCode.M_Success Then
                 CurrentVersion = Rsp.CurrentVersion
                 SupportedVersion = Rsp.SupportedVersion
                 bResult = True
@@ -228,7 +228,7 @@ Public Class LLRPComm
         Else
             ' Any other error, or no response at all, leaves both versions at 0 and returns False.
             If ErrRsp IsNot Nothing Then
-                If ErrRsp.LLRPStatus.StatusCode = StatusCodeEnum.M_UnsupportedVersion Then
+                If ErrRsp.LLRPStatus.StatusCode = StatusCode.M_UnsupportedVersion Then
                     '-- If we get an error, it's because we're sending an unsupported version.
                     '   Then the current and supported versions are what we're sending.
                     CurrentVersion = 1
@@ -248,7 +248,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of GET_READER_CAPABILITIES_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            If Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success Then
+            If Rsp.LLRPStatus.StatusCode = StatusCode.M_Success Then
                 ' This copies into a new list, so the caller does not hold the response's own
                 ' SubParameters collection.
                 Capabilities = New List(Of Parameter)(Rsp.SubParameters)
@@ -270,7 +270,7 @@ Public Class LLRPComm
         Config = Nothing
 
         If SendMessage(Of GET_READER_CONFIG_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            If Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success Then
+            If Rsp.LLRPStatus.StatusCode = StatusCode.M_Success Then
                 Config = New List(Of Parameter)(Rsp.SubParameters)
                 bResult = True
             End If
@@ -293,7 +293,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of SET_READER_CONFIG_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -304,7 +304,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of DELETE_ROSPEC_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -315,7 +315,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of DELETE_ACCESSSPEC_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -332,7 +332,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of SET_READER_CONFIG_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -356,7 +356,7 @@ Public Class LLRPComm
             ' Only AddROSpec records LastLLRPStatus. On a timeout neither branch runs, so the
             ' property keeps the value from an earlier call.
             mLastLLRPStatus = ADD_ROSPEC_RSP.LLRPStatus
-            bResult = ADD_ROSPEC_RSP.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = ADD_ROSPEC_RSP.LLRPStatus.StatusCode = StatusCode.M_Success
         Else
             If ADD_ROSPEC_ERR IsNot Nothing Then
                 mErrMsg = ADD_ROSPEC_ERR
@@ -373,7 +373,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of ENABLE_ROSPEC_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -384,7 +384,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of DISABLE_ROSPEC_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -395,7 +395,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of START_ROSPEC_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -406,7 +406,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of STOP_ROSPEC_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -417,7 +417,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of ADD_ACCESSSPEC_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -428,7 +428,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of ENABLE_ACCESSSPEC_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -439,7 +439,7 @@ Public Class LLRPComm
         Dim bResult As Boolean = False
 
         If SendMessage(Of DISABLE_ACCESSSPEC_RESPONSE)(Cmd, Rsp, ErrRsp) Then
-            bResult = Rsp.LLRPStatus.StatusCode = StatusCodeEnum.M_Success
+            bResult = Rsp.LLRPStatus.StatusCode = StatusCode.M_Success
         End If
         Return bResult
     End Function
@@ -460,7 +460,7 @@ Public Class LLRPComm
         If SendMessage(Cmd, RspFrame) Then
             ' RspFrame is never Nothing here, because InternalSendMessage returns True only after
             ' a frame with the matching ID was dequeued.
-            If RspFrame.Type = MESSAGE_TYPE.ERROR_MESSAGE Then
+            If RspFrame.Type = MessageType.ERROR_MESSAGE Then
                 ErrRsp = TryCast(RspFrame, ERROR_MESSAGE)
                 Return False
             Else
@@ -542,7 +542,7 @@ Public Class LLRPComm
     ''' <summary>
     ''' The default wait is infinite. InternalSendMessage passes CommandResponseTimeout instead.
     ''' </summary>
-    Protected Function RxRsp(ByRef Rsp As Message, Optional Timeout As Integer = Threading.Timeout.Infinite) As Boolean
+    Protected Function RxRsp(ByRef Rsp As Message, Optional Timeout As Integer = System.Threading.Timeout.Infinite) As Boolean
         Dim bResult As Boolean = False
         Rsp = Nothing
         Try
@@ -557,7 +557,7 @@ Public Class LLRPComm
         Return bResult
     End Function
 
-    Public Function RxResponse(Optional Timeout As Integer = Threading.Timeout.Infinite) As Message
+    Public Function RxResponse(Optional Timeout As Integer = System.Threading.Timeout.Infinite) As Message
         Dim Msg As Message = Nothing
         ' Returns Nothing when no frame arrives within Timeout.
         If mRxQueue.TryDequeue(Msg, Timeout) Then
@@ -581,18 +581,18 @@ Public Class LLRPComm
     Protected Sub ProcessNtf(NtfFrame As Message)
         Try
             Select Case NtfFrame.Type
-                Case MESSAGE_TYPE.RO_ACCESS_REPORT
+                Case MessageType.RO_ACCESS_REPORT
                     ' An exception thrown by a subscriber is swallowed below, so it never reaches
                     ' mRdr's receive callback. It does skip the remaining steps for this frame.
                     RaiseEvent OnRoAccessReportReceived(Me, CType(NtfFrame, RO_ACCESS_REPORT))
-                Case MESSAGE_TYPE.READER_EVENT_NOTIFICATION
+                Case MessageType.READER_EVENT_NOTIFICATION
                     RaiseEvent OnReaderEventNotification(Me, (CType(NtfFrame, READER_EVENT_NOTIFICATION).ReaderEventNotificationData))
                     ' This runs after the event is raised. If an OnReaderEventNotification handler
                     ' throws, the connection status is not updated and a waiting connect call
                     ' times out.
                     ProcessReaderEventNtf(CType(NtfFrame, READER_EVENT_NOTIFICATION))
 
-                Case MESSAGE_TYPE.KEEPALIVE
+                Case MessageType.KEEPALIVE
                     RaiseEvent OnKeepAlive(Me)
                     ' The ack is sent without waiting for a response, so it never reads from
                     ' mRxQueue.
@@ -606,7 +606,7 @@ Public Class LLRPComm
     Private Sub ProcessReaderEventNtf(ReaderEventNtfFrame As READER_EVENT_NOTIFICATION)
         For Each Param As Parameter In ReaderEventNtfFrame.ReaderEventNotificationData.SubParameters
             Select Case Param.Type
-                Case PARAMETER_TYPE.ConnectionAttemptEvent
+                Case ParameterType.ConnectionAttemptEvent
                     ' The status must be stored before the event is set, because the waiting
                     ' connect call reads mConnectionStatus as soon as WaitOne returns. The event
                     ' stays set if nobody is waiting, so a later wait returns at once with this
@@ -618,19 +618,19 @@ Public Class LLRPComm
 
                 ' This does not signal mSocketConnectHold, so a connect call that is waiting still
                 ' times out.
-                Case PARAMETER_TYPE.ConnectionCloseEvent
+                Case ParameterType.ConnectionCloseEvent
                     '-- Socket closed.
-                    mConnectionStatus = ConnectionAttemptStatusType.Other_Failure
+                    mConnectionStatus = ConnectionAttemptStatusType.Failed_Reason_Other_Than_A_Connection_Already_Exists
 
-                Case PARAMETER_TYPE.AntennaEvent
+                Case ParameterType.AntennaEvent
 
-                Case PARAMETER_TYPE.ReaderExceptionEvent
+                Case ParameterType.ReaderExceptionEvent
 
-                Case PARAMETER_TYPE.ROSpecEvent
+                Case ParameterType.ROSpecEvent
 
-                Case PARAMETER_TYPE.ReportBufferLevelWarningEvent
+                Case ParameterType.ReportBufferLevelWarningEvent
 
-                Case PARAMETER_TYPE.ReportBufferOverflowErrorEvent
+                Case ParameterType.ReportBufferOverflowErrorEvent
 
             End Select
         Next

@@ -52,11 +52,11 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Microseconds = br.ReadUInt64
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Microseconds)
         End Sub
 
@@ -96,11 +96,11 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Microseconds = br.ReadUInt64
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Microseconds)
         End Sub
 
@@ -149,11 +149,11 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Microseconds = br.ReadUInt64
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Microseconds)
         End Sub
 
@@ -194,11 +194,11 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Microseconds = br.ReadUInt64
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Microseconds)
         End Sub
 
@@ -243,11 +243,11 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             TagCount = br.ReadUInt16
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(TagCount)
         End Sub
 
@@ -289,11 +289,11 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             OpSpecID = br.ReadUInt16()
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(OpSpecID)
         End Sub
 
@@ -337,11 +337,11 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             AccessSpecID = br.ReadUInt32()
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(AccessSpecID)
         End Sub
 
@@ -387,7 +387,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim PositionStart As Long = br.Position()
             ' No bytes are read between PositionStart and this line, so Remaining equals DataSize
             ' and the whole body is parsed as sub-parameters.
@@ -396,7 +396,7 @@ Namespace LLRP
             SubParameters = ParameterFactory.ParseAll(br, Remaining)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(SubParameters)
         End Sub
 
@@ -442,7 +442,7 @@ Namespace LLRP
             Get
                 ' For example, the fixed fields add 10 bytes to the header size, and the nested
                 ' timestamp's own size is added on top.
-                Return CType(SizeOf_TLVHdr + SizeOf_UInt32 + SizeOf_UInt32 + SizeOf_Byte + SizeOf_Byte + SizeOf(Timestamp), UInt16)
+                Return CType(SizeOf_UInt32 + SizeOf_UInt32 + SizeOf_Byte + SizeOf_Byte + SizeOf(Timestamp), UInt16)
             End Get
         End Property
 
@@ -451,7 +451,7 @@ Namespace LLRP
         ''' nested timestamp parameter read by the factory. Reads must stay in step with
         ''' EncodeDataInto.
         ''' </summary>
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Frequency = br.ReadUInt32
             Bandwidth = br.ReadUInt32
             AverageRSSI = br.ReadByte
@@ -460,7 +460,7 @@ Namespace LLRP
             Timestamp = ParameterFactory.ParseOne(br)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Frequency)
             bw.Write(Bandwidth)
             bw.Write(AverageRSSI)
@@ -514,7 +514,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim PositionStart As Long = br.Position()
             Dim SubParameters As List(Of Parameter)
             ' Nothing has been read since PositionStart, so Remaining equals DataSize.
@@ -524,10 +524,10 @@ Namespace LLRP
             ' Parses every sub-parameter first and then takes those of the EventNotificationState
             ' type. The bounds 0 and Integer.MaxValue allow an empty list or any number of
             ' entries.
-            EventNotificationState = AddParameters(Of EventNotificationState)(SubParameters, LLRP.EventNotificationState._Type, 0, Integer.MaxValue)
+            EventNotificationState = AddParameters(Of EventNotificationState)(SubParameters, 0, 0, Integer.MaxValue)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(EventNotificationState)
         End Sub
 
@@ -574,30 +574,30 @@ Namespace LLRP
 
         Public Overrides ReadOnly Property DataSize() As UInt16
             Get
-                Return CType(SizeOf_TLVHdr + SizeOf_UInt16 + SizeOf_Byte, UInt16)
+                Return CType(SizeOf_UInt16 + SizeOf_Byte, UInt16)
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             ' EventType is 16 bits wide here; ROSpecEvent writes its event type as a single byte.
             EventType = CType(br.ReadUInt16(), NotificationEventType)
             Dim Flags As Byte = br.ReadByte()
 
-            ' Bit 0 of the flags byte is the notification state and bits 1 to 7 are kept as
-            ' Reserved. For example, 0x05 gives NotificationState True and Reserved 2.
-            Reserved = CType((Flags >> 1) And &H7F, Byte)
-            NotificationState = TestBit(Flags, 0)
+            ' Bit 7 of the flags byte is the notification state and bits 6 to 0 are kept as
+            ' Reserved. For example, 0x82 gives NotificationState True and Reserved 2.
+            Reserved = CType(Flags And &H7F, Byte)
+            NotificationState = TestBit(Flags, 7)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             ' The enum is narrowed to UInt16 to match the 2-byte field read in ParseDataFrom.
             bw.Write(CType(EventType, UInt16))
 
             Dim Flags As Byte = &H0
-            SetBit(Flags, 0, NotificationState)
-            ' Reserved is masked to 7 bits and shifted above bit 0, so it can never overwrite the
-            ' state bit. Keeping the parsed Reserved value lets the byte re-encode unchanged.
-            Flags = CType(Flags Or CType((Reserved And &H7F) << 1, Byte), Byte)
+            SetBit(Flags, 7, NotificationState)
+            ' Reserved is masked to 7 bits below bit 7, so it can never overwrite the state bit.
+            ' Keeping the parsed Reserved value lets the byte re-encode unchanged.
+            Flags = CType(Flags Or CType(Reserved And &H7F, Byte), Byte)
 
             bw.Write(Flags)
         End Sub
@@ -643,7 +643,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim PositionStart As Long = br.Position()
 
             ' The timestamp is always the first item in the body; it must be read before the
@@ -658,7 +658,7 @@ Namespace LLRP
             SubParameters = ParameterFactory.ParseAll(br, Remaining)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(Timestamp)
             bw.Write(SubParameters)
         End Sub
@@ -698,18 +698,18 @@ Namespace LLRP
         Public Overrides ReadOnly Property DataSize() As UInt16
             Get
                 ' Two UInt16 fields, 4 bytes on top of the header.
-                Return CType(SizeOf_TLVHdr + SizeOf_UInt16 + SizeOf_UInt16, UInt16)
+                Return CType(SizeOf_UInt16 + SizeOf_UInt16, UInt16)
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             HopTableID = br.ReadUInt16()
             ' The table ID comes before the channel index; EncodeDataInto writes them in the same
             ' order.
             NextChannelIndex = br.ReadUInt16()
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(HopTableID)
             bw.Write(NextChannelIndex)
         End Sub
@@ -749,27 +749,27 @@ Namespace LLRP
 
         Public Overrides ReadOnly Property DataSize() As UInt16
             Get
-                Return CType(SizeOf_TLVHdr + SizeOf_UInt16 + SizeOf_Byte, UInt16)
+                Return CType(SizeOf_UInt16 + SizeOf_Byte, UInt16)
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             GPIPortNumber = br.ReadUInt16()
             Dim Flags As Byte = br.ReadByte()
-            ' Same layout as EventNotificationState: bit 0 is the GPI event flag and bits 1 to 7
-            ' are Reserved. For example, 0x03 gives GPIEvent True and Reserved 1.
-            GPIEvent = TestBit(Flags, 0)
-            Reserved = CType((Flags >> 1) And &H7F, Byte)
+            ' Same layout as EventNotificationState: bit 7 is the GPI event flag and bits 6 to 0
+            ' are Reserved. For example, 0x81 gives GPIEvent True and Reserved 1.
+            GPIEvent = TestBit(Flags, 7)
+            Reserved = CType(Flags And &H7F, Byte)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(GPIPortNumber)
 
             Dim Flags As Byte = &H0
-            SetBit(Flags, 0, GPIEvent)
-            ' Only the low 7 bits of Reserved are written, above bit 0, so the event flag bit
+            SetBit(Flags, 7, GPIEvent)
+            ' Only the low 7 bits of Reserved are written, below bit 7, so the event flag bit
             ' stays separate.
-            Flags = CType(Flags Or CType((Reserved And &H7F) << 1, Byte), Byte)
+            Flags = CType(Flags Or CType(Reserved And &H7F, Byte), Byte)
 
             bw.Write(Flags)
         End Sub
@@ -810,11 +810,11 @@ Namespace LLRP
         Public Overrides ReadOnly Property DataSize() As UInt16
             Get
                 ' One byte for the event type plus two 4-byte IDs, 9 bytes on top of the header.
-                Return CType(SizeOf_TLVHdr + SizeOf_Byte + SizeOf_UInt32 + SizeOf_UInt32, UInt16)
+                Return CType(SizeOf_Byte + SizeOf_UInt32 + SizeOf_UInt32, UInt16)
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             ' The event type is one byte on the wire, so ROSpecEventType values must fit in a
             ' Byte. The two IDs follow it in fixed order.
             EventType = CType(br.ReadByte, ROSpecEventType)
@@ -822,7 +822,7 @@ Namespace LLRP
             PreemptingROSpecID = br.ReadUInt32
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             ' The byte cast must match the single-byte read in ParseDataFrom, or the IDs after it
             ' would shift.
             bw.Write(CType(EventType, Byte))
@@ -868,15 +868,15 @@ Namespace LLRP
         Public Overrides ReadOnly Property DataSize() As UInt16
             Get
                 ' One byte for the percentage on top of the header.
-                Return CType(SizeOf_TLVHdr + SizeOf_Byte, UInt16)
+                Return CType(SizeOf_Byte, UInt16)
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             ReportBufferPercentageFull = br.ReadByte()
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             bw.Write(ReportBufferPercentageFull)
         End Sub
 
@@ -910,19 +910,19 @@ Namespace LLRP
 
         Public Overrides ReadOnly Property DataSize() As UInt16
             Get
-                ' This parameter carries no body, so its size is the header alone and parse and
-                ' encode read and write nothing.
-                Return SizeOf_TLVHdr
+                ' This parameter carries no body (Length adds the header), so parse and encode
+                ' read and write nothing.
+                Return 0
             End Get
         End Property
 
         ''' <summary>
         ''' Empty on purpose: there is no body to read.
         ''' </summary>
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
         End Sub
 
-        Protected Overrides Sub EncodeDataInto(ByVal bw As System.IO.BinaryWriter)
+        Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
         End Sub
 
         Protected Overrides Sub WriteFieldsTo(ByVal xw As System.Xml.XmlWriter)

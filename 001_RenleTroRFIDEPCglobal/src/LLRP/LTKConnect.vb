@@ -56,7 +56,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             GPIPortNum = br.ReadUInt16()
             ' One byte packs GPIEvent at bit index 7 and a three-bit Reserved field in bits 4 to
             ' 6. Bits 0 to 3 are read but not kept.
@@ -138,7 +138,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim StartPos As Long = br.Position
             ' CType does not check the byte against the enum's members, so an unknown value is
             ' kept as its number.
@@ -216,7 +216,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim StartPos As Long = br.Position
             AntennaIDs = br.ReadListOfUInt16()
             ' Every byte after the antenna ID list belongs to the sub-parameters.
@@ -279,7 +279,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim StartPos As Long = br.Position
             Me.AISpecStopTriggerType = CType(br.ReadByte(), AISpecStopTriggerType)
             Me.DurationTrigger = br.ReadUInt32()
@@ -355,7 +355,7 @@ Namespace LLRP
         ''' The layout is fixed and DataSize is not consulted, so the read order here must match
         ''' EncodeDataInto field for field.
         ''' </summary>
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Me.TriggerType = CType(br.ReadByte(), TagObservationTriggerType)
             Me.Reserved = br.ReadByte()
             Me.NumberOfTags = br.ReadUInt16()
@@ -427,7 +427,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim StartPos As Long = br.Position
             InventoryParameterSpecID = br.ReadUInt16()
             Me.ProtocolID = CType(br.ReadByte(), AirProtocols)
@@ -496,7 +496,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim StartPos As Long = br.Position
             Me.AntennaID = br.ReadUInt16()
             Me.StartFrequency = br.ReadUInt32()
@@ -565,7 +565,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Me.StopTriggerType = CType(br.ReadByte(), RFSurveySpecStopTriggerType)
             Me.Duration = br.ReadUInt32()
             Me.N = br.ReadUInt32()
@@ -628,7 +628,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim StartPos As Long = br.Position
             Me.LoopCount = br.ReadUInt32()
         End Sub
@@ -698,7 +698,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             Dim StartPos As Long = br.Position
             AccessSpecID = br.ReadUInt32()
             AntennaID = br.ReadUInt16()
@@ -787,7 +787,7 @@ Namespace LLRP
             End Get
         End Property
 
-        Protected Overrides Sub ParseDataFrom(ByVal br As System.IO.BinaryReader, ByVal DataSize As UInt16)
+        Protected Overrides Sub ParseDataFrom(ByVal br As BinaryReader, ByVal DataSize As UInt16)
             ' The type byte comes before the count, the same order EncodeDataInto writes them.
             AccessSpecStopTrigger = CType(br.ReadByte(), AccessSpecStopTriggerType)
             OperationCountValue = br.ReadUInt16()

@@ -150,13 +150,13 @@ Public MustInherit Class Message
         End If
         Word0 = br.ReadUInt16()
         ' Reserved
-        Reserved = ((Word0 >> 10) And &H7)
+        Reserved = ((Word0 >> 13) And &H7)
         ' Any nonzero reserved bits make the whole message fail to parse.
         If Reserved <> 0 Then
             Dim sMsg As String = String.Format("Header: Invalid {0:D}. Expected {1:D}", Reserved, 0)
             Throw New Exception(sMsg)
         End If
-        Version = ((Word0 >> 7) And &H7)
+        Version = ((Word0 >> 10) And &H7)
         Type = ((Word0 >> 0) And &H3FF)
         ' An object parses only its own message type. Bytes of another type throw instead of being
         ' read into the wrong fields.
@@ -182,8 +182,8 @@ Public MustInherit Class Message
 
     Protected Sub EncodeHeaderInto(ByVal bw As BinaryWriter)
         Dim Word0 As UInt16 = 0
-        Word0 = Word0 Or ((Me.mReserved And &H7) << 10)
-        Word0 = Word0 Or ((Me.mVersion And &H7) << 7)
+        Word0 = Word0 Or ((Me.mReserved And &H7) << 13)
+        Word0 = Word0 Or ((Me.mVersion And &H7) << 10)
         Word0 = Word0 Or ((Me.Type And &H3FF) << 0)
         bw.Write(Word0)
         bw.Write(Me.Length)
@@ -206,9 +206,9 @@ Public MustInherit Class Message
         Dim SavedOffset As Int64 = br.Position()
         Word0 = br.ReadUInt16()
         ' Reserved
-        Reserved = ((Word0 >> 10) And &H7)
+        Reserved = ((Word0 >> 13) And &H7)
         ' Version
-        Version = ((Word0 >> 7) And &H7)
+        Version = ((Word0 >> 10) And &H7)
         ' Type
         Type = ((Word0 >> 0) And &H3FF)
         ' Length

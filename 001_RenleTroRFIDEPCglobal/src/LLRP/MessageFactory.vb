@@ -68,91 +68,93 @@ Namespace LLRP
             ' There is no case for Message.CUSTOM_MESSAGE, so this returns Nothing for it even
             ' though ParseMessage accepts that type.
             Select Case Type
-                Case Message.GET_READER_CAPABILITIES
+                Case LLRP.MessageType.GET_SUPPORTED_VERSION
+                    Return NameOf(GET_SUPPORTED_VERSION)
+                Case LLRP.MessageType.GET_SUPPORTED_VERSION_RESPONSE
+                    Return NameOf(GET_SUPPORTED_VERSION_RESPONSE)
+                Case LLRP.MessageType.GET_READER_CAPABILITIES
                     ' NameOf yields the class name as a literal, so renaming a message class
                     ' changes the string returned here.
                     Return NameOf(GET_READER_CAPABILITIES)
-                Case Message.GET_READER_CAPABILITIES_RESPONSE
+                Case LLRP.MessageType.GET_READER_CAPABILITIES_RESPONSE
                     Return NameOf(GET_READER_CAPABILITIES_RESPONSE)
-                Case Message.ADD_ROSPEC
+                Case LLRP.MessageType.ADD_ROSPEC
                     Return NameOf(ADD_ROSPEC)
-                Case Message.ADD_ROSPEC_RESPONSE
+                Case LLRP.MessageType.ADD_ROSPEC_RESPONSE
                     Return NameOf(ADD_ROSPEC_RESPONSE)
-                Case Message.DELETE_ROSPEC
+                Case LLRP.MessageType.DELETE_ROSPEC
                     Return NameOf(DELETE_ROSPEC)
-                Case Message.DELETE_ROSPEC_RESPONSE
+                Case LLRP.MessageType.DELETE_ROSPEC_RESPONSE
                     Return NameOf(DELETE_ROSPEC_RESPONSE)
-                Case Message.START_ROSPEC
+                Case LLRP.MessageType.START_ROSPEC
                     Return NameOf(START_ROSPEC)
-                Case Message.START_ROSPEC_RESPONSE
+                Case LLRP.MessageType.START_ROSPEC_RESPONSE
                     Return NameOf(START_ROSPEC_RESPONSE)
-                Case Message.STOP_ROSPEC
+                Case LLRP.MessageType.STOP_ROSPEC
                     Return NameOf(STOP_ROSPEC)
-                Case Message.STOP_ROSPEC_RESPONSE
+                Case LLRP.MessageType.STOP_ROSPEC_RESPONSE
                     Return NameOf(STOP_ROSPEC_RESPONSE)
-                Case Message.ENABLE_ROSPEC
+                Case LLRP.MessageType.ENABLE_ROSPEC
                     Return NameOf(ENABLE_ROSPEC)
-                Case Message.ENABLE_ROSPEC_RESPONSE
+                Case LLRP.MessageType.ENABLE_ROSPEC_RESPONSE
                     Return NameOf(ENABLE_ROSPEC_RESPONSE)
-                Case Message.DISABLE_ROSPEC
+                Case LLRP.MessageType.DISABLE_ROSPEC
                     Return NameOf(DISABLE_ROSPEC)
-                Case Message.DISABLE_ROSPEC_RESPONSE
+                Case LLRP.MessageType.DISABLE_ROSPEC_RESPONSE
                     Return NameOf(DISABLE_ROSPEC_RESPONSE)
-                Case Message.GET_ROSPECS
+                Case LLRP.MessageType.GET_ROSPECS
                     Return NameOf(GET_ROSPECS)
-                Case Message.GET_ROSPECS_RESPONSE
+                Case LLRP.MessageType.GET_ROSPECS_RESPONSE
                     Return NameOf(GET_ROSPECS_RESPONSE)
-                Case Message.ADD_ACCESSSPEC
+                Case LLRP.MessageType.ADD_ACCESSSPEC
                     Return NameOf(ADD_ACCESSSPEC)
-                Case Message.ADD_ACCESSSPEC_RESPONSE
+                Case LLRP.MessageType.ADD_ACCESSSPEC_RESPONSE
                     Return NameOf(ADD_ACCESSSPEC_RESPONSE)
-                Case Message.DELETE_ACCESSSPEC
+                Case LLRP.MessageType.DELETE_ACCESSSPEC
                     Return NameOf(DELETE_ACCESSSPEC)
-                Case Message.DELETE_ACCESSSPEC_RESPONSE
+                Case LLRP.MessageType.DELETE_ACCESSSPEC_RESPONSE
                     Return NameOf(DELETE_ACCESSSPEC_RESPONSE)
-                Case Message.ENABLE_ACCESSSPEC
+                Case LLRP.MessageType.ENABLE_ACCESSSPEC
                     Return NameOf(ENABLE_ACCESSSPEC)
-                Case Message.ENABLE_ACCESSSPEC_RESPONSE
+                Case LLRP.MessageType.ENABLE_ACCESSSPEC_RESPONSE
                     Return NameOf(ENABLE_ACCESSSPEC_RESPONSE)
-                Case Message.DISABLE_ACCESSSPEC
+                Case LLRP.MessageType.DISABLE_ACCESSSPEC
                     Return NameOf(DISABLE_ACCESSSPEC)
-                Case Message.DISABLE_ACCESSSPEC_RESPONSE
+                Case LLRP.MessageType.DISABLE_ACCESSSPEC_RESPONSE
                     Return NameOf(DISABLE_ACCESSSPEC_RESPONSE)
-                Case Message.GET_ACCESSSPECS
+                Case LLRP.MessageType.GET_ACCESSSPECS
                     Return NameOf(GET_ACCESSSPECS)
-                ' The constant is spelled GET_ACCESSPECS_RESPONSE while the class, and so the
-                ' returned name, is GET_ACCESSSPECS_RESPONSE.
-                Case Message.GET_ACCESSPECS_RESPONSE
+                Case LLRP.MessageType.GET_ACCESSSPECS_RESPONSE
                     Return NameOf(GET_ACCESSSPECS_RESPONSE)
-                Case Message.CLIENT_REQUEST_OP
+                Case LLRP.MessageType.CLIENT_REQUEST_OP
                     Return NameOf(CLIENT_REQUEST_OP)
-                Case Message.CLIENT_REQUEST_OP_RESPONSE
+                Case LLRP.MessageType.CLIENT_REQUEST_OP_RESPONSE
                     Return NameOf(CLIENT_REQUEST_OP_RESPONSE)
-                Case Message.GET_READER_CONFIG
+                Case LLRP.MessageType.GET_READER_CONFIG
                     Return NameOf(GET_READER_CONFIG)
-                Case Message.GET_READER_CONFIG_RESPONSE
+                Case LLRP.MessageType.GET_READER_CONFIG_RESPONSE
                     Return NameOf(GET_READER_CONFIG_RESPONSE)
-                Case Message.SET_READER_CONFIG
+                Case LLRP.MessageType.SET_READER_CONFIG
                     Return NameOf(SET_READER_CONFIG)
-                Case Message.SET_READER_CONFIG_RESPONSE
+                Case LLRP.MessageType.SET_READER_CONFIG_RESPONSE
                     Return NameOf(SET_READER_CONFIG_RESPONSE)
-                Case Message.CLOSE_CONNECTION
+                Case LLRP.MessageType.CLOSE_CONNECTION
                     Return NameOf(CLOSE_CONNECTION)
-                Case Message.CLOSE_CONNECTION_RESPONSE
+                Case LLRP.MessageType.CLOSE_CONNECTION_RESPONSE
                     Return NameOf(CLOSE_CONNECTION_RESPONSE)
-                Case Message.GET_REPORT
+                Case LLRP.MessageType.GET_REPORT
                     Return NameOf(GET_REPORT)
-                Case Message.RO_ACCESS_REPORT
+                Case LLRP.MessageType.RO_ACCESS_REPORT
                     Return NameOf(RO_ACCESS_REPORT)
-                Case Message.READER_EVENT_NOTIFICATION
+                Case LLRP.MessageType.READER_EVENT_NOTIFICATION
                     Return NameOf(READER_EVENT_NOTIFICATION)
-                Case Message.KEEPALIVE
+                Case LLRP.MessageType.KEEPALIVE
                     Return NameOf(KEEPALIVE)
-                Case Message.KEEPALIVE_ACK
+                Case LLRP.MessageType.KEEPALIVE_ACK
                     Return NameOf(KEEPALIVE_ACK)
-                Case Message.ENABLE_EVENTS_AND_REPORTS
+                Case LLRP.MessageType.ENABLE_EVENTS_AND_REPORTS
                     Return NameOf(ENABLE_EVENTS_AND_REPORTS)
-                Case Message.ERROR_MESSAGE
+                Case LLRP.MessageType.ERROR_MESSAGE
                     Return NameOf(ERROR_MESSAGE)
                 ' Callers must handle Nothing; unlike ParseMessage, an unknown type does not throw
                 ' here.
@@ -179,91 +181,95 @@ Namespace LLRP
             Select Case MessageType
                 ' Each case must hand br to the class matching its constant. A constructor reading
                 ' the wrong layout would misread the rest of the stream.
-                Case Message.GET_READER_CAPABILITIES
+                Case LLRP.MessageType.GET_SUPPORTED_VERSION
+                    Return New GET_SUPPORTED_VERSION(br)
+                Case LLRP.MessageType.GET_SUPPORTED_VERSION_RESPONSE
+                    Return New GET_SUPPORTED_VERSION_RESPONSE(br)
+                Case LLRP.MessageType.GET_READER_CAPABILITIES
                     Return New GET_READER_CAPABILITIES(br)
-                Case Message.GET_READER_CAPABILITIES_RESPONSE
+                Case LLRP.MessageType.GET_READER_CAPABILITIES_RESPONSE
                     Return New GET_READER_CAPABILITIES_RESPONSE(br)
-                Case Message.ADD_ROSPEC
+                Case LLRP.MessageType.ADD_ROSPEC
                     Return New ADD_ROSPEC(br)
-                Case Message.ADD_ROSPEC_RESPONSE
+                Case LLRP.MessageType.ADD_ROSPEC_RESPONSE
                     Return New ADD_ROSPEC_RESPONSE(br)
-                Case Message.DELETE_ROSPEC
+                Case LLRP.MessageType.DELETE_ROSPEC
                     Return New DELETE_ROSPEC(br)
-                Case Message.DELETE_ROSPEC_RESPONSE
+                Case LLRP.MessageType.DELETE_ROSPEC_RESPONSE
                     Return New DELETE_ROSPEC_RESPONSE(br)
-                Case Message.START_ROSPEC
+                Case LLRP.MessageType.START_ROSPEC
                     Return New START_ROSPEC(br)
-                Case Message.START_ROSPEC_RESPONSE
+                Case LLRP.MessageType.START_ROSPEC_RESPONSE
                     Return New START_ROSPEC_RESPONSE(br)
-                Case Message.STOP_ROSPEC
+                Case LLRP.MessageType.STOP_ROSPEC
                     Return New STOP_ROSPEC(br)
-                Case Message.STOP_ROSPEC_RESPONSE
+                Case LLRP.MessageType.STOP_ROSPEC_RESPONSE
                     Return New STOP_ROSPEC_RESPONSE(br)
-                Case Message.ENABLE_ROSPEC
+                Case LLRP.MessageType.ENABLE_ROSPEC
                     Return New ENABLE_ROSPEC(br)
-                Case Message.ENABLE_ROSPEC_RESPONSE
+                Case LLRP.MessageType.ENABLE_ROSPEC_RESPONSE
                     Return New ENABLE_ROSPEC_RESPONSE(br)
-                Case Message.DISABLE_ROSPEC
+                Case LLRP.MessageType.DISABLE_ROSPEC
                     Return New DISABLE_ROSPEC(br)
-                Case Message.DISABLE_ROSPEC_RESPONSE
+                Case LLRP.MessageType.DISABLE_ROSPEC_RESPONSE
                     Return New DISABLE_ROSPEC_RESPONSE(br)
-                Case Message.GET_ROSPECS
+                Case LLRP.MessageType.GET_ROSPECS
                     Return New GET_ROSPECS(br)
-                Case Message.GET_ROSPECS_RESPONSE
+                Case LLRP.MessageType.GET_ROSPECS_RESPONSE
                     Return New GET_ROSPECS_RESPONSE(br)
-                Case Message.ADD_ACCESSSPEC
+                Case LLRP.MessageType.ADD_ACCESSSPEC
                     Return New ADD_ACCESSSPEC(br)
-                Case Message.ADD_ACCESSSPEC_RESPONSE
+                Case LLRP.MessageType.ADD_ACCESSSPEC_RESPONSE
                     Return New ADD_ACCESSSPEC_RESPONSE(br)
-                Case Message.DELETE_ACCESSSPEC
+                Case LLRP.MessageType.DELETE_ACCESSSPEC
                     Return New DELETE_ACCESSSPEC(br)
-                Case Message.DELETE_ACCESSSPEC_RESPONSE
+                Case LLRP.MessageType.DELETE_ACCESSSPEC_RESPONSE
                     Return New DELETE_ACCESSSPEC_RESPONSE(br)
-                Case Message.ENABLE_ACCESSSPEC
+                Case LLRP.MessageType.ENABLE_ACCESSSPEC
                     Return New ENABLE_ACCESSSPEC(br)
-                Case Message.ENABLE_ACCESSSPEC_RESPONSE
+                Case LLRP.MessageType.ENABLE_ACCESSSPEC_RESPONSE
                     Return New ENABLE_ACCESSSPEC_RESPONSE(br)
-                Case Message.DISABLE_ACCESSSPEC
+                Case LLRP.MessageType.DISABLE_ACCESSSPEC
                     Return New DISABLE_ACCESSSPEC(br)
-                Case Message.DISABLE_ACCESSSPEC_RESPONSE
+                Case LLRP.MessageType.DISABLE_ACCESSSPEC_RESPONSE
                     Return New DISABLE_ACCESSSPEC_RESPONSE(br)
-                Case Message.GET_ACCESSSPECS
+                Case LLRP.MessageType.GET_ACCESSSPECS
                     Return New GET_ACCESSSPECS(br)
-                Case Message.GET_ACCESSPECS_RESPONSE
+                Case LLRP.MessageType.GET_ACCESSSPECS_RESPONSE
                     Return New GET_ACCESSSPECS_RESPONSE(br)
-                Case Message.CLIENT_REQUEST_OP
+                Case LLRP.MessageType.CLIENT_REQUEST_OP
                     Return New CLIENT_REQUEST_OP(br)
-                Case Message.CLIENT_REQUEST_OP_RESPONSE
+                Case LLRP.MessageType.CLIENT_REQUEST_OP_RESPONSE
                     Return New CLIENT_REQUEST_OP_RESPONSE(br)
-                Case Message.GET_READER_CONFIG
+                Case LLRP.MessageType.GET_READER_CONFIG
                     Return New GET_READER_CONFIG(br)
-                Case Message.GET_READER_CONFIG_RESPONSE
+                Case LLRP.MessageType.GET_READER_CONFIG_RESPONSE
                     Return New GET_READER_CONFIG_RESPONSE(br)
-                Case Message.SET_READER_CONFIG
+                Case LLRP.MessageType.SET_READER_CONFIG
                     Return New SET_READER_CONFIG(br)
-                Case Message.SET_READER_CONFIG_RESPONSE
+                Case LLRP.MessageType.SET_READER_CONFIG_RESPONSE
                     Return New SET_READER_CONFIG_RESPONSE(br)
-                Case Message.CLOSE_CONNECTION
+                Case LLRP.MessageType.CLOSE_CONNECTION
                     Return New CLOSE_CONNECTION(br)
-                Case Message.CLOSE_CONNECTION_RESPONSE
+                Case LLRP.MessageType.CLOSE_CONNECTION_RESPONSE
                     Return New CLOSE_CONNECTION_RESPONSE(br)
-                Case Message.GET_REPORT
+                Case LLRP.MessageType.GET_REPORT
                     Return New GET_REPORT(br)
-                Case Message.RO_ACCESS_REPORT
+                Case LLRP.MessageType.RO_ACCESS_REPORT
                     Return New RO_ACCESS_REPORT(br)
-                Case Message.READER_EVENT_NOTIFICATION
+                Case LLRP.MessageType.READER_EVENT_NOTIFICATION
                     Return New READER_EVENT_NOTIFICATION(br)
-                Case Message.KEEPALIVE
+                Case LLRP.MessageType.KEEPALIVE
                     Return New KEEPALIVE(br)
-                Case Message.KEEPALIVE_ACK
+                Case LLRP.MessageType.KEEPALIVE_ACK
                     Return New KEEPALIVE_ACK(br)
-                Case Message.ENABLE_EVENTS_AND_REPORTS
+                Case LLRP.MessageType.ENABLE_EVENTS_AND_REPORTS
                     Return New ENABLE_EVENTS_AND_REPORTS(br)
-                Case Message.CUSTOM_MESSAGE
+                Case LLRP.MessageType.CUSTOM_MESSAGE
                     ' Custom messages never reach the unknown-type exception. They yield either
                     ' the registered parser's result or an UNKNOWN_CUSTOM_MESSAGE.
                     Return ParseCustomMessage(br)
-                Case Message.ERROR_MESSAGE
+                Case LLRP.MessageType.ERROR_MESSAGE
                     Return New ERROR_MESSAGE(br)
                 Case Else
                     ' The numeric type is put into the localized text, so the error shows which

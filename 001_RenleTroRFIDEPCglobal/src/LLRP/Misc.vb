@@ -165,7 +165,7 @@ Namespace LLRP
         ''' <remarks>Includes the length prefix.</remarks>
         Public Function SizeOf(ByVal Str As String) As UInt16
             Dim t As UInt16 = CType(Constants.PREFIX_LENGTH_BYTES, UInt16) 'start the size counter with the required size of a Length word
-            If (Not String.IsNullOrEmpty(Str)) Then t += CType(Str.Length, UInt16)
+            If (Not String.IsNullOrEmpty(Str)) Then t += CType(System.Text.Encoding.UTF8.GetByteCount(Str), UInt16)
 
             Return t
         End Function

@@ -6,6 +6,9 @@ Imports RenleTro.Logger
 
 Namespace LLRP
 Public Class Protocol
+	''' <summary>The range LLRPComm's message IDs run through before wrapping.</summary>
+	Public Const MsgIdMin As UInt32 = 1UI
+	Public Const MsgIdMax As UInt32 = UInt32.MaxValue
 	Public Delegate Sub OnMsgReceivedDelegate(ByVal RxFrame As Message)
 
 	Public Event OnMsgReceived As OnMsgReceivedDelegate

@@ -61,11 +61,11 @@ Namespace LLRP
 
             'Retrieve each specific parameter
             x = 0
-            Me.TagReportData = AddParameters(Of TagReportData)(Parameters, x, &HF0, &HF1)
+            Me.TagReportData = AddParameters(Of TagReportData)(Parameters, x, 0, Integer.MaxValue)
             x += Me.TagReportData.Count
-            Me.RFSurveyReportData = AddParameters(Of RFSurveyReportData)(Parameters, x, &HF2, &HF3)
+            Me.RFSurveyReportData = AddParameters(Of RFSurveyReportData)(Parameters, x, 0, Integer.MaxValue)
             x += Me.RFSurveyReportData.Count
-            Me.CustomParameters = AddParameters(Of CustomParameter)(Parameters, x, &HF4, &HF5)
+            Me.CustomParameters = AddParameters(Of CustomParameter)(Parameters, x, 0, Integer.MaxValue)
         End Sub
         Protected Overrides Sub EncodeDataInto(ByVal bw As BinaryWriter)
             'Write the body data

@@ -138,8 +138,9 @@ Namespace LLRP
 
         Public Sub Write(ByVal Value As String)
             If Value Is Nothing Then Value = ""
-            Write(CType(Value.Length, UInt16))
-            Write(System.Text.Encoding.UTF8.GetBytes(Value))
+            Dim Bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(Value)
+            Write(CType(Bytes.Length, UInt16))
+            Write(Bytes)
         End Sub
 
         Public Sub Write(ByVal bv As BitVector)
@@ -160,6 +161,124 @@ Namespace LLRP
             Next
         End Sub
 
+    End Class
+
+    ''' <summary>
+    ''' The mirror of BinaryWriter: reads LLRP's big-endian fields, length-prefixed strings, bit
+    ''' vectors and lists from a byte array.
+    ''' </summary>
+    Public Class BinaryReader
+        Protected mData() As Byte
+        Protected mPosition As Long
+
+        Public Sub New(ByVal Data() As Byte)
+            mData = If(Data, New Byte() {})
+        End Sub
+
+        Public Property Position() As Long
+            Get
+                Return mPosition
+            End Get
+            Set(ByVal Value As Long)
+                mPosition = Value
+            End Set
+        End Property
+
+        Public ReadOnly Property BytesRemaining() As Long
+            Get
+                Return mData.Length - mPosition
+            End Get
+        End Property
+
+        Public ReadOnly Property EndOfData() As Boolean
+            Get
+                Return BytesRemaining <= 0
+            End Get
+        End Property
+
+        Public Function PeekByte() As Byte
+            Dim Value As Byte = ReadByte()
+            mPosition -= 1
+            Return Value
+        End Function
+
+        Public Function PeekUInt16() As UInt16
+            Dim Value As UInt16 = ReadUInt16()
+            mPosition -= 2
+            Return Value
+        End Function
+
+        Public Function ReadByte() As Byte
+            If BytesRemaining < 1 Then Throw New IO.EndOfStreamException()
+            mPosition += 1
+            Return mData(CInt(mPosition - 1))
+        End Function
+
+        Public Function ReadBytes(ByVal Count As Integer) As Byte()
+            If Count < 0 OrElse BytesRemaining < Count Then Throw New IO.EndOfStreamException()
+            Dim Result(Count - 1) As Byte
+            Array.Copy(mData, mPosition, Result, 0, Count)
+            mPosition += Count
+            Return Result
+        End Function
+
+        Public Function ReadByteArray(ByVal Count As UInt32) As Byte()
+            Return ReadBytes(CInt(Count))
+        End Function
+
+        ''' <summary>Reads Count bytes as one big-endian number.</summary>
+        Private Function ReadBigEndian(ByVal Count As Integer) As UInt64
+            Dim Value As UInt64 = 0
+            For Each b As Byte In ReadBytes(Count)
+                Value = (Value << 8) Or b
+            Next
+            Return Value
+        End Function
+
+        Public Function ReadUInt16() As UInt16
+            Return CUShort(ReadBigEndian(2))
+        End Function
+
+        Public Function ReadInt16() As Int16
+            Return BitConverter.ToInt16(BitConverter.GetBytes(ReadUInt16()), 0)
+        End Function
+
+        Public Function ReadUInt32() As UInt32
+            Return CUInt(ReadBigEndian(4))
+        End Function
+
+        Public Function ReadUInt64() As UInt64
+            Return ReadBigEndian(8)
+        End Function
+
+        Public Function ReadString() As String
+            Return System.Text.Encoding.UTF8.GetString(ReadBytes(ReadUInt16()))
+        End Function
+
+        Public Function ReadBitVector() As BitVector
+            Dim BitCount As UInt16 = ReadUInt16()
+            Return New BitVector(BitCount, ReadBytes(BitVector.CalcByteCountFromBitCount(BitCount)))
+        End Function
+
+        Public Function ReadListOfByte() As List(Of Byte)
+            Return New List(Of Byte)(ReadBytes(ReadUInt16()))
+        End Function
+
+        Public Function ReadListOfUInt16() As List(Of UInt16)
+            Dim Result As New List(Of UInt16)
+            For i As Integer = 1 To ReadUInt16()
+                Result.Add(ReadUInt16())
+            Next
+            Return Result
+        End Function
+
+        Public Function ReadListOfUInt32() As List(Of UInt32)
+            Dim Result As New List(Of UInt32)
+            For i As Integer = 1 To ReadUInt16()
+                Result.Add(ReadUInt32())
+            Next
+            Return Result
+        End Function
     End Class
 #End Region
 

@@ -789,4 +789,208 @@ Namespace LLRP
         CUSTOM_MESSAGE = 1023
         ERROR_MESSAGE = 100
     End Enum
+
+    ' LLRP 1.0.1's codes for the reader operation, report, event and status fields.
+    Public Enum ROSpecState As Byte
+        Disabled = 0
+        Inactive = 1
+        Active = 2
+    End Enum
+
+    Public Enum ROSpecStartTriggerType As Byte
+        Null = 0
+        Immediate = 1
+        Periodic = 2
+        GPI = 3
+    End Enum
+
+    Public Enum ROSpecStopTriggerType As Byte
+        Null = 0
+        Duration = 1
+        GPItrigger = 2
+    End Enum
+
+    Public Enum TagObservationTriggerType As Byte
+        Upon_Seeing_N_Tags_Or_Timeout = 0
+        Upon_Seeing_No_More_New_Tags_For_Tms_Or_Timeout = 1
+        N_Attempts_To_See_All_Tags_In_FOV_Or_Timeout = 2
+    End Enum
+
+    Public Enum RFSurveySpecStopTriggerType As Byte
+        Null = 0
+        Duration = 1
+        N_Iterations_Through_Frequency_Range = 2
+    End Enum
+
+    Public Enum NotificationEventType As UInt16
+        Upon_Hopping_To_Next_Channel = 0
+        GPI_Event = 1
+        ROSpec_Event = 2
+        Report_Buffer_Fill_Warning = 3
+        Reader_Exception_Event = 4
+        RFSurvey_Event = 5
+        AISpec_Event = 6
+        AISpec_Event_With_Details = 7
+        Antenna_Event = 8
+    End Enum
+
+    Public Enum ROSpecEventType As Byte
+        Start_Of_ROSpec = 0
+        End_Of_ROSpec = 1
+        Preemption_Of_ROSpec = 2
+    End Enum
+
+    Public Enum RFSurveyEventType As Byte
+        Start_Of_RFSurvey = 0
+        End_Of_RFSurvey = 1
+    End Enum
+
+    Public Enum ROReportTriggerType As Byte
+        None = 0
+        Upon_N_Tags_Or_End_Of_AISpec = 1
+        Upon_N_Tags_Or_End_Of_ROSpec = 2
+    End Enum
+
+    Public Enum StatusCode As UInt16
+        M_Success = 0
+        M_ParameterError = 100
+        M_FieldError = 101
+        M_UnexpectedParameter = 102
+        M_MissingParameter = 103
+        M_DuplicateParameter = 104
+        M_OverflowParameter = 105
+        M_OverflowField = 106
+        M_UnknownParameter = 107
+        M_UnknownField = 108
+        M_UnsupportedMessage = 109
+        M_UnsupportedVersion = 110
+        M_UnsupportedParameter = 111
+        P_ParameterError = 200
+        P_FieldError = 201
+        P_UnexpectedParameter = 202
+        P_MissingParameter = 203
+        P_DuplicateParameter = 204
+        P_OverflowParameter = 205
+        P_OverflowField = 206
+        P_UnknownParameter = 207
+        P_UnknownField = 208
+        P_UnsupportedParameter = 209
+        A_Invalid = 300
+        A_OutOfRange = 301
+        R_DeviceError = 401
+    End Enum
+
+    Public Enum ParameterType As UInt16
+        AntennaID = 1
+        FirstSeenTimestampUTC_Microseconds = 2
+        FirstSeenTimestampUptime_Microseconds = 3
+        LastSeenTimestampUTC_Microseconds = 4
+        LastSeenTimestampUptime_Microseconds = 5
+        PeakRSSI = 6
+        ChannelIndex = 7
+        TagSeenCount = 8
+        ROSpecID = 9
+        InventoryParameterSpecID = 10
+        C1G2CRC = 11
+        C1G2PC = 12
+        EPC_96 = 13
+        SpecIndex = 14
+        ClientRequestOpSpecResult = 15
+        AccessSpecID = 16
+        OpSpecID = 17
+        C1G2SingulationDetails = 18
+        UTCTimestamp = 128
+        Uptime = 129
+        GeneralDeviceCapabilities = 137
+        ReceiveSensitivityTableEntry = 139
+        PerAntennaAirProtocol = 140
+        GPIOCapabilities = 141
+        LLRPCapabilities = 142
+        RegulatoryCapabilities = 143
+        UHFBandCapabilities = 144
+        TransmitPowerLevelTableEntry = 145
+        FrequencyInformation = 146
+        FrequencyHopTable = 147
+        FixedFrequencyTable = 148
+        PerAntennaReceiveSensitivityRange = 149
+        ROSpec = 177
+        ROBoundarySpec = 178
+        ROSpecStartTrigger = 179
+        PeriodicTriggerValue = 180
+        GPITriggerValue = 181
+        ROSpecStopTrigger = 182
+        AISpec = 183
+        AISpecStopTrigger = 184
+        TagObservationTrigger = 185
+        InventoryParameterSpec = 186
+        RFSurveySpec = 187
+        RFSurveySpecStopTrigger = 188
+        AccessSpec = 207
+        AccessSpecStopTrigger = 208
+        AccessCommand = 209
+        ClientRequestOpSpec = 210
+        ClientRequestResponse = 211
+        LLRPConfigurationStateValue = 217
+        Identification = 218
+        GPOWriteData = 219
+        KeepaliveSpec = 220
+        AntennaProperties = 221
+        AntennaConfiguration = 222
+        RFReceiver = 223
+        RFTransmitter = 224
+        GPIPortCurrentState = 225
+        EventsAndReports = 226
+        ROReportSpec = 237
+        TagReportContentSelector = 238
+        AccessReportSpec = 239
+        TagReportData = 240
+        EPCData = 241
+        RFSurveyReportData = 242
+        FrequencyRSSILevelEntry = 243
+        ReaderEventNotificationSpec = 244
+        EventNotificationState = 245
+        ReaderEventNotificationData = 246
+        HoppingEvent = 247
+        GPIEvent = 248
+        ROSpecEvent = 249
+        ReportBufferLevelWarningEvent = 250
+        ReportBufferOverflowErrorEvent = 251
+        ReaderExceptionEvent = 252
+        RFSurveyEvent = 253
+        AISpecEvent = 254
+        AntennaEvent = 255
+        ConnectionAttemptEvent = 256
+        ConnectionCloseEvent = 257
+        LLRPStatus = 287
+        FieldError = 288
+        ParameterError = 289
+        C1G2LLRPCapabilities = 327
+        C1G2UHFRFModeTable = 328
+        C1G2UHFRFModeTableEntry = 329
+        C1G2InventoryCommand = 330
+        C1G2Filter = 331
+        C1G2TagInventoryMask = 332
+        C1G2TagInventoryStateAwareFilterAction = 333
+        C1G2TagInventoryStateUnawareFilterAction = 334
+        C1G2RFControl = 335
+        C1G2SingulationControl = 336
+        C1G2TagInventoryStateAwareSingulationAction = 337
+        C1G2TagSpec = 338
+        C1G2TargetTag = 339
+        C1G2Read = 341
+        C1G2Write = 342
+        C1G2Kill = 343
+        C1G2Lock = 344
+        C1G2LockPayload = 345
+        C1G2BlockErase = 346
+        C1G2BlockWrite = 347
+        C1G2EPCMemorySelector = 348
+        C1G2ReadOpSpecResult = 349
+        C1G2WriteOpSpecResult = 350
+        C1G2KillOpSpecResult = 351
+        C1G2LockOpSpecResult = 352
+        C1G2BlockEraseOpSpecResult = 353
+        C1G2BlockWriteOpSpecResult = 354
+        Custom = 1023
+    End Enum
 End Namespace
