@@ -107,9 +107,9 @@ Public Class MOTO_PURGE_TAGS
     '/ </remarks>
     Public Overrides ReadOnly Property CustomDataSize As UShort
         Get
-            ' The fixed part is six bytes, so an empty SubParameters list gives 6. Each
-            ' sub-parameter adds its own encoded length, e.g. one 8-byte parameter gives 14.
-            Return 4 + 1 + 1 + SizeOf(Of Parameter)(Me.SubParameters) ' 4 + 1 + 1 = VID + Msg_Subtype + Byte
+            ' The flag byte; CUSTOM_MESSAGE adds the VID and subtype. Each sub-parameter adds its
+            ' own encoded length, e.g. one 8-byte parameter gives 9.
+            Return 1 + SizeOf(Of Parameter)(Me.SubParameters)
         End Get
     End Property
 

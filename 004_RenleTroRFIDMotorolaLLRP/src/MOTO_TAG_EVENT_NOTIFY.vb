@@ -81,9 +81,8 @@ Public Class MOTO_TAG_EVENT_NOTIFY : Inherits MOTO_CUSTOM_MESSAGE
 
     Public Overrides ReadOnly Property CustomDataSize As UShort
         Get
-            ' The size is a constant six bytes, because the class has no fields that could
-            ' vary it.
-            Return 4 + 1 + 1 ' VID (4 Bytes) + Msg_Subtype Byte (1 Bytes) + Reserved Byte (1 Bytes)
+            ' The size is constant, because the class has no fields that could vary it.
+            Return 1 ' Reserved Byte (1 Byte); CUSTOM_MESSAGE adds the VID and subtype
         End Get
     End Property
 

@@ -18,9 +18,9 @@ Public NotInheritable Class ParameterFactory
         Dim ParameterType, ParameterSubtype As UInteger
         Call CustomParameter.PeekParameterInfo(br, ParameterType, ParameterSubtype)
 
-        ' Only custom parameters are handled here. Anything else yields Nothing before any
-        ' byte is read.
-        If ParameterType <> CUSTOMPARAMETER Then Return Nothing
+        ' PeekParameterInfo hands back the vendor identifier here. Only Motorola's custom
+        ' parameters are handled; anything else yields Nothing before any byte is read.
+        If ParameterType <> MotoCustomParameter._VendorIdentifier Then Return Nothing
 
         ' we've peeked at it, but stream is in the same state
 
@@ -474,10 +474,10 @@ Public Class MotoGeneralCapabilities
         ' CanReportGeneralCustomParameter and CanReportRadioVersion and clears
         ' CanReportReaderHardwarePartNumber.
         Dim b As Byte = br.ReadByte()
-        CanReportGeneralCustomParameter = Misc.TestBit(b, &H80)
-        CanReportReaderHardwarePartNumber = Misc.TestBit(b, &H40)
-        CanReportRadioVersion = Misc.TestBit(b, &H20)
-        Reserved = CByte(b >> 5 And &H1F)
+        CanReportGeneralCustomParameter = Misc.TestBit(b, 7)
+        CanReportReaderHardwarePartNumber = Misc.TestBit(b, 6)
+        CanReportRadioVersion = Misc.TestBit(b, 5)
+        Reserved = CByte(b And &H1F)
 
     End Sub
 
@@ -486,10 +486,10 @@ Public Class MotoGeneralCapabilities
 
         ' The flag byte starts from zero, so any bit not set below goes out as 0.
         Dim b As Byte = 0
-        Misc.SetBit(b, &H80, CanReportGeneralCustomParameter)
-        Misc.SetBit(b, &H40, CanReportReaderHardwarePartNumber)
-        Misc.SetBit(b, &H20, CanReportRadioVersion)
-        b = b Or CByte((Reserved And &H1F) << 5)
+        Misc.SetBit(b, 7, CanReportGeneralCustomParameter)
+        Misc.SetBit(b, 6, CanReportReaderHardwarePartNumber)
+        Misc.SetBit(b, 5, CanReportRadioVersion)
+        b = b Or CByte(Reserved And &H1F)
         bw.Write(b)
     End Sub
 
