@@ -112,6 +112,13 @@ Imports RenleTro.GalaxyTRACK.AIM.MelleLio
         _Reserved_5 = 5
         _Reserved_6 = 6
         _Reserved_7 = 7
+        ''' <summary>The name the scanning screens use for a single molded part.</summary>
+        Item = SingleItem
+        ''' <summary>
+        ''' What an AIM-96 tag converted to AIM-128 is filed as: a single item, since the program
+        ''' reads the written tag back and the decoding constructor accepts only 0..2.
+        ''' </summary>
+        Other = SingleItem
     End Enum
 
 #Region " Constants "
@@ -1139,8 +1146,8 @@ Imports RenleTro.GalaxyTRACK.AIM.MelleLio
     Protected Friend Sub New()
 
         ' The PC word must pass the AFI check in the next constructor, which throws for any
-        ' AFI other than &H8..&HA.
-        Me.New(&H3108, New UInt16() {0, 0, 0, 0, 0, 0, 0, 0})
+        ' AFI other than &H8..&HA, and announce the 8 data words.
+        Me.New(&H4108, New UInt16() {0, 0, 0, 0, 0, 0, 0, 0})
 
     End Sub
 

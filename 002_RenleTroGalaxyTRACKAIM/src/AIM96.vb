@@ -311,7 +311,8 @@ Public Class AIM96
 	
 	Public ReadOnly Property ItemData As String
 		Get
-			Return String.Format( "{0:D}.{1:D}.{2:D}", _
+			' The part number keeps at least the 4 digits the URI pattern needs.
+			Return String.Format( "{0:D}.{1:D}.{2:D4}", _
 									Me.ProcCode, _
 									Me.PaintCount, _
 									Me.PartNumber )

@@ -72,11 +72,11 @@ Friend Class HostComm
          ' Send UpTime (days/hours/minutes/Seconds.Milliseconds)
          Dim UpTimeStr As String = "P" & UpTime.Days.ToString & "DT" & UpTime.Hours.ToString & _
                                    "H" & UpTime.Minutes.ToString & "M" & UpTime.Seconds & _
-                                   "." & UpTime.Milliseconds & "S"
-         ' An uptime of 1 d 2 h 3 min 4 s 250 ms is sent as P1DT2H3M4.250S. The reply time is
-         ' applied here without checking CurrentTimeSpecified.
+                                   "." & UpTime.Milliseconds.ToString("D3") & "S"
+         ' An uptime of 1 d 2 h 3 min 4 s 5 ms is sent as P1DT2H3M4.005S. The reply time is
+         ' applied only when the host sent one.
          Dim sr As StationReply = w.SetStationStatus(UpTimeStr, IsEnabled, IsRunning, ReaderOnLine)
-         UpdateClock(sr.CurrentTime)
+         If sr.CurrentTimeSpecified Then UpdateClock(sr.CurrentTime)
          IsSuccess = True
 
       Catch ex As Exception

@@ -77,3 +77,19 @@ Public Class ProcessCodesRecord
    End Function
 
 End Class
+
+Public Class ColorsRecord
+   <XmlElement(Order:=0)> _
+   Public ColorCode As Integer
+
+   <XmlElement(Order:=1, IsNullable:=True)> _
+   Public ColorDesc As String
+
+   <XmlElement(Order:=2, IsNullable:=True)> _
+   Public ColorShortDesc As String
+
+   Public Overrides Function ToString() As String
+      Return String.Format("{0} - {1} : {2}", Me.ColorCode, Me.ColorDesc, Me.ColorShortDesc)
+   End Function
+
+End Class

@@ -1,4 +1,4 @@
-#If _MyType = "Windows" Then
+#If _MyType = "Empty" Then
 
 Imports System.Reflection 
 Imports System.IO 
