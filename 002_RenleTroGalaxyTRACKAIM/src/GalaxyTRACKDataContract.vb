@@ -253,11 +253,29 @@ End Class
 ''' </summary>
 <System.Xml.Serialization.XmlTypeAttribute(Namespace:="http://schemas.datacontract.org/2004/07/RenleTro.GalaxyTRACK.AIM")>  _
 Public Class StationReply
+    Private currentTimeField As Date
+
+    Private currentTimeFieldSpecified As Boolean
+
     <System.Xml.Serialization.XmlElementAttribute(Order:=0)>  _
-    Public CurrentTime As Date
+    Public Property CurrentTime() As Date
+        Get
+            Return Me.currentTimeField
+        End Get
+        Set
+            Me.currentTimeField = value
+        End Set
+    End Property
 
     <System.Xml.Serialization.XmlIgnoreAttribute()>  _
-    Public CurrentTimeSpecified As Boolean
+    Public Property CurrentTimeSpecified() As Boolean
+        Get
+            Return Me.currentTimeFieldSpecified
+        End Get
+        Set
+            Me.currentTimeFieldSpecified = value
+        End Set
+    End Property
 
     <System.Xml.Serialization.XmlElementAttribute(Order:=1)>  _
     Public IsError As Boolean
