@@ -7,4 +7,4 @@ dotnet build AimMobleApp.slnx -c Release -nologo -v q
 PACKAGES=$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: *//')
 export MONO_IOMAP=all
 xvfb-run -a mono "$PACKAGES/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
-    tests/bin/Release/net48/Tests.dll -noshadow -xml tests/bin/results.xml "$@"
+    tests/bin/Release/net48/Tests.dll -noshadow -appdomains denied -xml tests/bin/results.xml "$@"

@@ -1266,13 +1266,13 @@ Public Class LLRPControl
 
         Dim TagSpec As New C1G2TagSpec()
         ' A mask length of 0 matches any tag.
-        TagSpec.SubParameters.Add(New C1G2TargetTag(C1G2MemoryBank.EPC_Bank, True, 0, 0, Nothing, 0, Nothing))
+        TagSpec.SubParameters.Add(New C1G2TargetTag(C1G2MemoryBank.EPC, True, 0, 0, Nothing, 0, Nothing))
 
 
         Dim AccessCmd As New AccessCommand()
         AccessCmd.SubParameters.Add(TagSpec)
         ' Reads 6 words, 96 bits, from TID word 0; they come back as ReadData.
-        AccessCmd.SubParameters.Add(New C1G2Read(1, 0, C1G2MemoryBank.TID_Bank, 0, 6))
+        AccessCmd.SubParameters.Add(New C1G2Read(1, 0, C1G2MemoryBank.TID, 0, 6))
 
         Dim AReportSpec As AccessReportSpec = New AccessReportSpec(AccessReportTriggerType.End_Of_AccessSpec)
         Dim TempAccessSpec As New AccessSpec(AccessSpecId, AntennaId, AirProtocols.EPCGlobalClass1Gen2, AccessSpecState.Disabled, ROSpecId)
@@ -1310,7 +1310,7 @@ Public Class LLRPControl
             Dim C1G2Fltr As New C1G2Filter()
             C1G2Fltr.TruncateAction = C1G2TruncateAction.Do_Not_Truncate
 
-            C1G2Fltr.SubParameters.Add(New C1G2TagInventoryMask(C1G2MemoryBank.TID_Bank, 0, 32, New Byte() {&HE2, &H0, &H65, &H75}))
+            C1G2Fltr.SubParameters.Add(New C1G2TagInventoryMask(C1G2MemoryBank.TID, 0, 32, New Byte() {&HE2, &H0, &H65, &H75}))
             C1G2Fltr.SubParameters.Add(New C1G2TagInventoryStateUnawareFilterAction(C1G2StateUnawareAction.Unselect_DoNothing))
             C1G2InvCmd.SubParameters.Add(C1G2Fltr)
         End If
@@ -1394,7 +1394,7 @@ Public Class LLRPControl
             Dim C1G2Fltr As New C1G2Filter()
             C1G2Fltr.TruncateAction = C1G2TruncateAction.Do_Not_Truncate
 
-            C1G2Fltr.SubParameters.Add(New C1G2TagInventoryMask(C1G2MemoryBank.TID_Bank, 0, 32, New Byte() {&HE2, &H0, &H65, &H75}))
+            C1G2Fltr.SubParameters.Add(New C1G2TagInventoryMask(C1G2MemoryBank.TID, 0, 32, New Byte() {&HE2, &H0, &H65, &H75}))
             C1G2Fltr.SubParameters.Add(New C1G2TagInventoryStateUnawareFilterAction(C1G2StateUnawareAction.Unselect_DoNothing))
             C1G2InvCmd.SubParameters.Add(C1G2Fltr)
         End If
@@ -1535,14 +1535,14 @@ Public Class LLRPControl
         ' per request.
         Dim AccessSpecStoptrg As New AccessSpecStopTrigger(AccessSpecStopTriggerType.Operation_Count, 1)
         Dim C1g2TgSpec As New C1G2TagSpec()
-        C1g2TgSpec.SubParameters.Add(New C1G2TargetTag(C1G2MemoryBank.EPC_Bank, True, 16, numBitsInTag, tagBitArray, numBitsInTag, TagToEncode.GetFullDataAsBytes()))
+        C1g2TgSpec.SubParameters.Add(New C1G2TargetTag(C1G2MemoryBank.EPC, True, 16, numBitsInTag, tagBitArray, numBitsInTag, TagToEncode.GetFullDataAsBytes()))
         Dim AccessCmd As New AccessCommand()
         AccessCmd.SubParameters.Add(C1g2TgSpec)
 
         Dim TempList As New List(Of UInt16)(TagDataToWrite.GetFullData())
 
         ' OpSpec 3 writes the encoding's full data into the EPC bank from word pointer 1.
-        AccessCmd.SubParameters.Add(New C1G2Write(3, 0, C1G2MemoryBank.EPC_Bank, 1, TempList))
+        AccessCmd.SubParameters.Add(New C1G2Write(3, 0, C1G2MemoryBank.EPC, 1, TempList))
 
         Dim AccesspecrptSpec As New AccessReportSpec(AccessReportTriggerType.End_Of_AccessSpec)
         Dim AcessSpec As New AccessSpec(AccessSpecId, AntennaId, AirProtocols.EPCGlobalClass1Gen2, AccessSpecState.Disabled, ROSpecId)
@@ -1566,14 +1566,14 @@ Public Class LLRPControl
         Dim AccessSpecStoptrg As New AccessSpecStopTrigger(AccessSpecStopTriggerType.Operation_Count, 1)
 
         Dim C1g2TgSpec As New C1G2TagSpec()
-        C1g2TgSpec.SubParameters.Add(New C1G2TargetTag(C1G2MemoryBank.EPC_Bank, True, 16, 112, New Byte() {&HFF, &HFF, 0, 0, 0, 0, 0, 0, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF}, 112, TagToEncode.GetFullDataAsBytes()))
+        C1g2TgSpec.SubParameters.Add(New C1G2TargetTag(C1G2MemoryBank.EPC, True, 16, 112, New Byte() {&HFF, &HFF, 0, 0, 0, 0, 0, 0, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF}, 112, TagToEncode.GetFullDataAsBytes()))
 
         Dim AccessCmd As New AccessCommand()
         AccessCmd.SubParameters.Add(C1g2TgSpec)
 
         Dim TempList As New List(Of UInt16)(ArrayEx.GetSubset(TagDataToWrite.GetEPCData(), 0, 3))
 
-        AccessCmd.SubParameters.Add(New C1G2Write(4, 0, C1G2MemoryBank.EPC_Bank, 2, TempList))
+        AccessCmd.SubParameters.Add(New C1G2Write(4, 0, C1G2MemoryBank.EPC, 2, TempList))
 
         Dim AccesspecrptSpec As New AccessReportSpec(AccessReportTriggerType.End_Of_AccessSpec)
 
@@ -1597,10 +1597,10 @@ Public Class LLRPControl
         '                    ClientRequestOpSpec
         '======================================================
         Dim C1g2TgSpec As New C1G2TagSpec()
-        C1g2TgSpec.SubParameters.Add(New C1G2TargetTag(C1G2MemoryBank.EPC_Bank, True, 16, 112, New Byte() {&HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF}, 112, EPCTag.GetFullDataAsBytes()))
+        C1g2TgSpec.SubParameters.Add(New C1G2TargetTag(C1G2MemoryBank.EPC, True, 16, 112, New Byte() {&HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF}, 112, EPCTag.GetFullDataAsBytes()))
         Dim AccessCmd As New AccessCommand()
         AccessCmd.SubParameters.Add(C1g2TgSpec)
-        AccessCmd.SubParameters.Add(New C1G2Write(1, 0, C1G2MemoryBank.Reserved_Bank, 0, KILL_PASSWORD_LIST))
+        AccessCmd.SubParameters.Add(New C1G2Write(1, 0, C1G2MemoryBank.Reserved, 0, KILL_PASSWORD_LIST))
         AccessCmd.SubParameters.Add(New C1G2Kill(2, KILL_PASSWORD))
         ' Results arrive with each RO report rather than at the end of the AccessSpec, which is
         ' why HandleTagReport sees write and kill results per entry.

@@ -383,7 +383,7 @@ Public Class frmMain
                 RFID_ReadTags(False)
                 If mRunMode = RunModes.LookingForTags Then
                     LogMsg(LogLevel.CodeTrace, "mRdrMgr_RFIDReadPerformed: Stopped Read-RunMode Looking: {0}", TagList.Item(0).ToString)
-                    For Each Tag In TagList
+                    For Each Tag As LLRPControl.TagActivity In TagList
                         Try
                             AIMTagToWrite = Nothing
 
@@ -494,7 +494,7 @@ Public Class frmMain
                     Next
 
                 ElseIf mRunMode = RunModes.VerifyingTag Then
-                    For Each Tag In TagList
+                    For Each Tag As LLRPControl.TagActivity In TagList
                         AimTagWritten = Nothing
                         ' A tag that is not an AIM128 gives Nothing here and is passed over
                         ' without failing the verification.
