@@ -3,7 +3,6 @@ Imports System.Windows.Forms
 Imports AimMobleApp
 
 ''' <summary>003: the program starts its main screen with its settings, statuses and scanner.</summary>
-<Collection("Program")>
 Public Class AppStartTests
 
     <Fact>

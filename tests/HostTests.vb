@@ -3,7 +3,6 @@ Imports GalaxyTRACKHost
 Imports RenleTro.GalaxyTRACK.AIM
 
 ''' <summary>HostControl's jobs against the stand-in GalaxyTRACK host, started on free ports.</summary>
-<Collection("Program")>
 Public Class HostTests
 
     ''' <summary>A host stand-in on free ports with its own database file and log.</summary>
