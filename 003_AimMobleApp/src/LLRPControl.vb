@@ -1637,6 +1637,8 @@ Public Class LLRPControl
             Dim ReadOpSpecResult As C1G2ReadOpSpecResult = Nothing
             Dim ReadResult As C1G2ReadOpSpecResult = Nothing
             Dim TagList As New List(Of TagActivity)
+            ' Set when this report carries a write result, i.e. comes from the second step.
+            Dim WriteResultSeen As Boolean = False
             ' An empty report while killing becomes a "Tag Not Found" failure. Other states still
             ' reach the dispatch below: while reading it raises RFIDTagsRead with an empty list,
             ' and while writing it fails with "No Tag Found".
@@ -1743,16 +1745,17 @@ Public Class LLRPControl
                             TagList.Add(New TagActivity(Tm, AntennaId, PeakRSSI))
                         Else
                             HandleWriteTagResponse(EPCEncodingFactory.Create(Tm), WriteOpSpecResult)
+                            WriteResultSeen = True
                         End If
 
                 End Select
             Next
 
             ' Dispatch happens once per report. Tags collected in the Inventory state are not
-            ' forwarded anywhere.
+            ' forwarded anywhere, and a report carrying the write result starts no new write.
             Select Case mCurrentState
                 Case CtrlState.WritingTag, CtrlState.RewritingTag
-                    HandleWriteTagRead(TagList)
+                    If Not WriteResultSeen Then HandleWriteTagRead(TagList)
                 Case CtrlState.ReadingTag
                     mEventQueue.Enqueue(New CtrlEvent(CtrlEventId.TagsRead, TagList))
                 Case CtrlState.KillingTag, CtrlState.Inventory, CtrlState.FinishRecodingTag, CtrlState.RecodingTag
@@ -1832,8 +1835,8 @@ Public Class LLRPControl
         mWriteTagReq = New WriteTagRequest(WTR)
 
         ' Expected word count, e.g. NumWords 6 gives 7, because the write starts at word pointer
-        ' 1, one word ahead of the EPC.
-        mCorrectNumWordsToWrite = CUShort(WTR.TagData.NumWords + 1)
+        ' 1, one word ahead of the EPC; a rewrite writes 3 EPC words from word pointer 2.
+        mCorrectNumWordsToWrite = CUShort(If(WTR.ReWrite, 3, WTR.TagData.NumWords + 1))
         mROSpec = BuildROSpec(500, True)
         mLLRPComm.AddROSpec(mROSpec)
         mLLRPComm.EnableROSpec(mROSpec.ROSpecID)
