@@ -68,3 +68,18 @@ Public NotInheritable Class FormDriver
         mCloser.Dispose()
     End Sub
 End Class
+
+''' <summary>Standard input for the scanner stand-in: each Scan is one line it reads.</summary>
+Public Class ScanInput
+    Inherits TextReader
+
+    Private ReadOnly mLines As New Concurrent.BlockingCollection(Of String)
+
+    Public Sub Scan(ByVal Code As String)
+        mLines.Add(Code)
+    End Sub
+
+    Public Overrides Function ReadLine() As String
+        Return mLines.Take()
+    End Function
+End Class

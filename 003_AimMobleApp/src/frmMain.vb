@@ -432,14 +432,18 @@ Public Class frmMain
 
                                 'Insert the Tag read into the Observation Table, then
                                 'use this value until the tag is succesfully writtein over....
-                                Dim tagObservation As New TagObservation(Now, AIMTagToWrite.GetHexStringFull, _
-                                                                         My.Settings.StationId.ToString, _
-                                                                         1, 1, TagObservation.ObservationType.ReadUntaggedDataTag)
-                                ' Unlike the AIM96 path, a failed insert here only warns, and the
-                                ' tag is still checked and prepared for writing.
-                                If Not mHostCtrl.LogTagObservation(tagObservation) Then
-                                    MessageBox.Show("Error Inserting Tag Read in Database", "DB Error", _
-                                                     MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
+                                ' A tag that is not an AIM128 is logged nowhere; the check below
+                                ' reports it.
+                                If AIMTagToWrite IsNot Nothing Then
+                                    Dim tagObservation As New TagObservation(Now, AIMTagToWrite.GetHexStringFull, _
+                                                                             My.Settings.StationId.ToString, _
+                                                                             1, 1, TagObservation.ObservationType.ReadUntaggedDataTag)
+                                    ' Unlike the AIM96 path, a failed insert here only warns, and the
+                                    ' tag is still checked and prepared for writing.
+                                    If Not mHostCtrl.LogTagObservation(tagObservation) Then
+                                        MessageBox.Show("Error Inserting Tag Read in Database", "DB Error", _
+                                                         MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
+                                    End If
                                 End If
                             End If
                             'End of temporary conversion code!
@@ -454,9 +458,6 @@ Public Class frmMain
                                 ' This is an exact string comparison of the host's FromPart with
                                 ' the part number on the tag, so case and spacing must match.
                                 If mCurrentMoldPartNbr = AIMTagToWrite.PartNumber Then
-                                    LogMsg(LogLevel.CodeTrace, "mRdrMgr_RFIDReadPerformed.SetState to Correctpart")
-                                    SetState(RunModes.CorrectPartRead)
-
                                     'Starting with AimR6 we read the Tag first (and the MoldedPN on the Tag, 
                                     'We then compare our ROUTED Part number to make sure the Molded PN matches
                                     'then we copy the Routing PN back to the tag, Even though they Should be 
@@ -467,6 +468,10 @@ Public Class frmMain
                                     Else
                                         AIMTagToWrite.ProcessCode = CByte(0)
                                     End If
+                                    ' Write is enabled only once the tag holds the operation part
+                                    ' number; a number the tag refuses throws before this.
+                                    LogMsg(LogLevel.CodeTrace, "mRdrMgr_RFIDReadPerformed.SetState to Correctpart")
+                                    SetState(RunModes.CorrectPartRead)
                                 Else
                                     MsgBox("The Molded part number does not conform to " & _
                                            "the Routing Part Scanned", _
