@@ -436,23 +436,9 @@ Public Class frmScanCart
                                     If m_FoundPart = False Then
                                         AppLogger.LogMsg(RenleTro.Logger.LogLevel.Diagnostic, _
                                        "mRdrMgr_RFIDReadPerformed-Found New Part: {0}", mAIMTag.PartNumber)
+                                        ' The Ship observation for a new part number is logged
+                                        ' once, where the part is added below.
                                         AimPartClass = New clsAIMParts(mAIMTag)
-                                        If Me.ScanType = "SHIP" Then
-                                            Dim obs As New TagObservation(Now, _
-                                                                          mAIMTag.GetHexStringFull, _
-                                                                         My.Settings.StationId.ToString(), _
-                                                                         1, 1, TagObservation.ObservationType.Ship)
-
-                                            If Not mHostCtrl.LogTagObservation(obs) Then
-                                                MessageBox.Show("Error Inserting Tag Observation in Database", "DB Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
-                                            Else
-                                                AppLogger.LogMsg(RenleTro.Logger.LogLevel.Diagnostic, _
-                                                                "Tag Observation successful:  Part:{0}  SN:{1}  Date:{2}", _
-                                                                 Me.mAIMTag.PartNumber(), Me.mAIMTag.SerialNumber, Me.mAIMTag.MfrDate.ToShortDateString())
-
-                                            End If
-
-                                        End If
                                     End If
 
                                 End If
