@@ -1,3 +1,4 @@
+' Part of the LLRP reader stand-in (Reader.vb): the tags in its field.
 Imports System.IO
 
 ''' <summary>
