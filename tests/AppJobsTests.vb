@@ -17,7 +17,7 @@ Public Class AppJobsTests
 
         Public Sub New(ByVal ParamArray Tags As String())
             Field = New ReaderTests.TestReader(Tags)
-            FormDriver.PlaceSettings(Function(Text) Text.Replace("<HostPort>14221<", "<HostPort>" & Host.HttpPort & "<").Replace("127.0.0.1,1433;", "127.0.0.1," & Host.SqlPort & ";"))
+            Host.PlaceSettings()
             Console.SetIn(Scanner)
             Main = New frmMain()
             Main.Show()

@@ -28,6 +28,11 @@ Public Class HostTests
             mServer = New HostServer(DbFile, HttpPort, SqlPort, Log)
         End Sub
 
+        ''' <summary>Puts the program's settings file in place, pointed at this host's ports.</summary>
+        Public Sub PlaceSettings()
+            FormDriver.PlaceSettings(Function(Text) Text.Replace("<HostPort>14221<", "<HostPort>" & HttpPort & "<").Replace("127.0.0.1,1433;", "127.0.0.1," & SqlPort & ";"))
+        End Sub
+
         Public Function LogText() As String
             SyncLock Log
                 Return Log.ToString()

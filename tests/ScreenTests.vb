@@ -45,7 +45,7 @@ Public Class ScreenTests
     <Fact>
     Public Sub ShipScanSendsOneShipObservationPerCountedTag()
         Using Host As New HostTests.TestHost(), Field As New ReaderTests.TestReader(TagLine("4711", 1, 1), TagLine("5820", 1, 2), TagLine("5820", 2, 3))
-            FormDriver.PlaceSettings(Function(Text) Text.Replace("<HostPort>14221<", "<HostPort>" & Host.HttpPort & "<").Replace("127.0.0.1,1433;", "127.0.0.1," & Host.SqlPort & ";"))
+            Host.PlaceSettings()
             Using Driver As New FormDriver(), Ship As New frmScanCart() With {.ScanType = "SHIP"}
                 Ship.Show()
                 Assert.True(FormDriver.PumpUntil(Function() FormDriver.Find(Of Label)(Ship, "lblReaderStatus").Text = "Connected" AndAlso FormDriver.Find(Of Label)(Ship, "lblHostStatus").Text = "On-Line", 20000))
