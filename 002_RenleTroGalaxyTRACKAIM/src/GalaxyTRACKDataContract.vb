@@ -279,9 +279,6 @@ Public Class StationReply
 
     <System.Xml.Serialization.XmlElementAttribute(Order:=1)>  _
     Public IsError As Boolean
-
-    <System.Xml.Serialization.XmlElementAttribute(Order:=2)>  _
-    Public Message As String
 End Class
 
 ''' <summary>

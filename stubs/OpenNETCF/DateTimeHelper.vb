@@ -17,9 +17,3 @@ Namespace WindowsCE
         End Property
     End Class
 End Namespace
-
-Namespace Threading
-    ''' <summary>Imported by the program; nothing in it is used.</summary>
-    Friend Module Placeholder
-    End Module
-End Namespace
