@@ -154,9 +154,11 @@ Public Class BaseLibraryTests
         Listener.Start()
         Dim Port As Integer = CType(Listener.LocalEndpoint, IPEndPoint).Port
         Dim Lines As New BlockingQueue(Of String)(10)
+        Dim Changes As New List(Of Boolean)
         Using Conn As New EthernetConnection("127.0.0.1", Port)
             Conn.LineDelimiter = vbLf
             AddHandler Conn.LineRx, Sub(Sender, Line) Lines.Enqueue(Line)
+            AddHandler Conn.ConnectionStatusChanged, Sub(Sender, IsConnected) Changes.Add(IsConnected)
             Assert.True(Conn.Connect())
             Using Peer As TcpClient = Listener.AcceptTcpClient()
                 Assert.True(Conn.Send("ping" & vbLf))
@@ -169,7 +171,9 @@ Public Class BaseLibraryTests
                 Peer.GetStream().Write(System.Text.Encoding.UTF8.GetBytes("pong" & vbLf), 0, 5)
                 Assert.Equal("pong", Lines.Dequeue(5000))
             End Using
+            Conn.Disconnect()
         End Using
+        Assert.Equal({True, False}, Changes)
         Listener.Stop()
         ' Nothing listens on the port any more: the timed connect fails and closes the socket.
         Dim Sock As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
@@ -247,14 +251,14 @@ Public Class BaseLibraryTests
         Next
         Source.Open()
         Dim Fill = Source.CreateCommand()
-        Fill.CommandText = "INSERT INTO Part VALUES ('A1', 2, '2020-01-02 03:04:05'); INSERT INTO Part VALUES ('B''2', NULL, NULL)"
+        Fill.CommandText = "INSERT INTO Part VALUES ('A1', 2, '2020-01-02 03:04:05'); INSERT INTO Part VALUES ('B''2', NULL, '1900-01-01 00:00:00')"
         Fill.ExecuteNonQuery()
         Assert.True(CopyTable(Source, Destination, "Part"))
         Assert.Equal(ConnectionState.Closed, Source.State)
         Assert.True(CopyTable(Source, Destination, "Part"))
         Destination.Open()
         Dim Check = Destination.CreateCommand()
-        Check.CommandText = "SELECT Nbr, Qty FROM Part ORDER BY Nbr"
+        Check.CommandText = "SELECT Nbr, Qty, Made FROM Part ORDER BY Nbr"
         Dim Rows = Check.ExecuteReader()
         Assert.True(Rows.Read())
         Assert.Equal("A1", Rows(0))
@@ -262,6 +266,8 @@ Public Class BaseLibraryTests
         Assert.True(Rows.Read())
         Assert.Equal("B'2", Rows(0))
         Assert.True(Rows.IsDBNull(1))
+        ' A date before 1901 is copied as NULL.
+        Assert.True(Rows.IsDBNull(2))
         Assert.False(Rows.Read())
         Rows.Close()
         Destination.Close()

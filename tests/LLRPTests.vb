@@ -137,6 +137,7 @@ Public Class LLRPTests
         Dim First = Report.TagReportData(0).SubParameters
         Assert.Equal(New UShort() {&H3074, &H257B, &HF719, &H4E40, 0, &H1A85}, First.OfType(Of EPC96)().Single().EPCAsWords)
         Assert.Equal(CSByte(-52), First.OfType(Of PeakRSSI)().Single().PeakRSSI)
+        Assert.Equal("E28011000001000200030004", First.OfType(Of C1G2ReadOpSpecResult)().Single().ReadDataHexString)
         Assert.Equal(New UShort() {1, 2, 3, 4, 5, 6, 7, 8}, Report.TagReportData(1).SubParameters.OfType(Of EPCData)().Single().EPCAsWords)
         ' The notification flag is bit 7 of its byte; TID in a memory bank field is 0x80.
         Dim Flags As Byte() = New EventNotificationState(NotificationEventType.Antenna_Event, True).Encode()
@@ -189,7 +190,28 @@ Public Class LLRPTests
         Assert.True(Reader.Join(5000))
         Assert.IsType(Of GET_SUPPORTED_VERSION)(Seen(0))
         Assert.IsType(Of KEEPALIVE_ACK)(Seen(1))
+        Assert.Equal(77UI, Seen(1).MessageID)
         Listener.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub LLRPCommTellsTheLinkStatusAndGoesOnAfterAReport()
+        Dim Free As New TcpListener(IPAddress.Loopback, 0)
+        Free.Start()
+        Dim Port As Integer = CType(Free.LocalEndpoint, IPEndPoint).Port
+        Free.Stop()
+        Dim TagFile As String = IO.Path.GetTempFileName()
+        Using New LLRPReader.ReaderServer(TagFile, Port)
+            Dim Comm As New LLRPComm()
+            Dim Changes As New List(Of Boolean)
+            AddHandler Comm.ConnectionStatusChanged, Sub(s, IsConnected) Changes.Add(IsConnected)
+            Assert.True(Comm.ConnectAndWait("127.0.0.1", Port))
+            Assert.True(Comm.GetReport())
+            Dim Current, Supported As UShort
+            Assert.True(Comm.GetSupportedVersion(Current, Supported))
+            Comm.Disconnect()
+            Assert.Equal({True, False}, Changes)
+        End Using
     End Sub
 
     Private Shared Sub Send(ByVal Stream As NetworkStream, ByVal Msg As Message)

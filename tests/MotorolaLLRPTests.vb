@@ -25,6 +25,28 @@ Public Class MotorolaLLRPTests
     End Sub
 
     <Fact>
+    Public Sub EachMessageAndParameterParsesTheBytesItEncodes()
+        Dim Notify As New Moto.MOTO_TAG_EVENT_NOTIFY(9)
+        Dim NotifyBytes As Byte() = Notify.Encode()
+        Assert.Equal(CInt(Notify.Length), NotifyBytes.Length)
+        Assert.Equal(NotifyBytes, MessageFactory.Parse(NotifyBytes).Encode())
+        Dim TimeRange As New Moto.MotoFilterTimeRange(Moto.MotoTimeFormat.UTC_Timestamp, Moto.MotoMatch.Within_Range)
+        TimeRange.SubParameters.Add(New Moto.MotoUTCTimestamp(1UL))
+        TimeRange.SubParameters.Add(New Moto.MotoUTCTimestamp(2UL))
+        Dim RSSIRange As New Moto.MotoFilterRSSIRange() With {.Reserved = 5}
+        RSSIRange.SubParameters.Add(New Moto.MotoUTCTimestamp(3UL))
+        Dim Permalock As New Moto.MotoC1G2BlockPermalockOpSpecResult() With {.OpSpecID = 4, .Status = New List(Of UShort) From {&HFF00}}
+        For Each Param As Parameter In {New Moto.MotoC1G2LLRPCapabilities(True, False, True, False, True) With {.Version = 2}, Permalock, TimeRange, RSSIRange}
+            Dim Bytes As Byte() = Param.Encode()
+            Dim Reader As New BinaryReader(Bytes.Concat({CByte(&HAA)}).ToArray())
+            Dim Back As Parameter = ParameterFactory.ParseOne(Reader)
+            Assert.IsType(Param.GetType(), Back)
+            Assert.Equal(Bytes, Back.Encode())
+            Assert.Equal(CByte(&HAA), Reader.ReadByte())
+        Next
+    End Sub
+
+    <Fact>
     Public Sub OtherVendorsCustomMessageStaysUnknown()
         Dim Other As New UNKNOWN_CUSTOM_MESSAGE(7) With {.EncodedVendorIdentifier = 99, .EncodedMessageSubtype = 3, .Payload = New Byte() {1, 2}}
         Dim Back As Message = MessageFactory.Parse(Other.Encode())

@@ -87,16 +87,18 @@ Public Class MOTO_TAG_EVENT_NOTIFY : Inherits MOTO_CUSTOM_MESSAGE
     End Property
 
     ''' <summary>
-    ''' Nothing is read, because the message has no fields to fill. It only signals that the
-    ''' reader's Tag Event List holds an event.
+    ''' Only the reserved byte is read, because the message has no fields to fill. It only signals
+    ''' that the reader's Tag Event List holds an event.
     ''' </summary>
     Protected Overrides Sub ParseCustomDataFrom(ByVal br As BinaryReader, ByVal CustomDataSize As UInteger)
+        br.ReadByte()
     End Sub
 
     ''' <summary>
-    ''' Nothing is written, because there are no fields of its own to encode.
+    ''' Only the reserved byte, as zero, is written, because there are no fields of its own to encode.
     ''' </summary>
     Protected Overrides Sub EncodeCustomDataInto(ByVal bw As BinaryWriter)
+        bw.Write(CByte(0))
     End Sub
 
     ''' <summary>

@@ -593,7 +593,7 @@ Public Class MotoFilterTimeRange
         TimeFormat = CType(br.ReadByte, MotoTimeFormat)
         Match = CType(br.ReadByte, MotoMatch)
 
-        Dim remaining As UInt16 = DataSize - CType(br.Position - pos, UInt16)
+        Dim remaining As UInt16 = CustomDataSize - CType(br.Position - pos, UInt16)
 
         SubParameters = Parameter.ParseParameters(br, remaining)
 
@@ -722,7 +722,7 @@ Public Class MotoFilterRSSIRange
         Match = CType(br.ReadByte, MotoMatch)
         Reserved = br.ReadByte()
 
-        Dim remaining As UInt16 = Me.DataSize - CType(br.Position - pos, UInt16)
+        Dim remaining As UInt16 = CustomDataSize - CType(br.Position - pos, UInt16)
 
         SubParameters = Parameter.ParseParameters(br, remaining)
 

@@ -127,8 +127,8 @@ Public Class MotoC1G2LLRPCapabilities
 
     Public Overrides ReadOnly Property CustomDataSize() As UShort
         Get
-            ' Version takes 4 bytes and the flag byte 1, giving 9.
-            Return 9
+            ' Version takes 4 bytes and the flag byte 1, giving 5.
+            Return 5
         End Get
     End Property
 
@@ -548,7 +548,7 @@ Public Class MotoC1G2BlockPermalockOpSpecResult
 
     Public Overrides ReadOnly Property CustomDataSize() As UShort
         Get
-            Return 5 + SizeOf(Status)
+            Return 3 + SizeOf(Status)
         End Get
     End Property
 

@@ -201,6 +201,9 @@ Public Class ReaderSession
             Case TypeOf Request Is DELETE_ACCESSSPEC
                 DeleteSpecs(Nothing, DirectCast(Request, DELETE_ACCESSSPEC).AccessSpecID)
                 Send(Response(Request))
+            Case TypeOf Request Is GET_REPORT
+                ' Each inventory's report goes out as it ends, so no report data is held: the reply is empty.
+                Send(New RO_ACCESS_REPORT(Request.MessageID))
             Case TypeOf Request Is CLOSE_CONNECTION
                 Send(Response(Request))
                 Return False

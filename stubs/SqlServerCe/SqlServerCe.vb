@@ -227,8 +227,20 @@ Public NotInheritable Class SqlCeParameter
         Me.Value = Value
     End Sub
 
+    Private mDbType As DbType?
+
     Public Property SqlDbType As SqlDbType = SqlDbType.NVarChar
-    Public Overrides Property DbType As DbType = DbType.String
+
+    ''' <summary>Until it is set, the type follows the value, as SQL Server Compact's does.</summary>
+    Public Overrides Property DbType As DbType
+        Get
+            Return If(mDbType, New SqliteParameter() With {.Value = Value}.DbType)
+        End Get
+        Set(ByVal value As DbType)
+            mDbType = value
+        End Set
+    End Property
+
     Public Overrides Property Direction As ParameterDirection = ParameterDirection.Input
     Public Overrides Property IsNullable As Boolean
     Public Overrides Property ParameterName As String
@@ -239,7 +251,7 @@ Public NotInheritable Class SqlCeParameter
     Public Overrides Property Value As Object
 
     Public Overrides Sub ResetDbType()
-        DbType = DbType.String
+        mDbType = Nothing
     End Sub
 End Class
 

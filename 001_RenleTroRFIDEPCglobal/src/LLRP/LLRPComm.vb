@@ -184,6 +184,7 @@ Public Class LLRPComm
 
             'Disconnect from reader - via protocol obj
             mRdr.Disconnect()
+            RaiseEvent ConnectionStatusChanged(Me, False)
         Catch ex As Exception
 
         End Try
@@ -594,9 +595,9 @@ Public Class LLRPComm
 
                 Case MessageType.KEEPALIVE
                     RaiseEvent OnKeepAlive(Me)
-                    ' The ack is sent without waiting for a response, so it never reads from
-                    ' mRxQueue.
-                    SendMessageNoReply(New KEEPALIVE_ACK(NtfFrame.MessageID))
+                    ' The ack carries the KEEPALIVE's ID and is sent without waiting for a
+                    ' response, so it never reads from mRxQueue.
+                    SendMessageNoProcessingNoReply(New KEEPALIVE_ACK(NtfFrame.MessageID))
             End Select
         Catch ex As Exception
 
@@ -615,12 +616,14 @@ Public Class LLRPComm
                     '-- If we're waiting for a command, it will clear it. Otherwise, we'll miss
                     '   ConnectionAttemptEvent notifications.
                     mSocketConnectHold.Set()
+                    RaiseEvent ConnectionStatusChanged(Me, mConnectionStatus = ConnectionAttemptStatusType.Success)
 
                 ' This does not signal mSocketConnectHold, so a connect call that is waiting still
                 ' times out.
                 Case ParameterType.ConnectionCloseEvent
                     '-- Socket closed.
                     mConnectionStatus = ConnectionAttemptStatusType.Failed_Reason_Other_Than_A_Connection_Already_Exists
+                    RaiseEvent ConnectionStatusChanged(Me, False)
 
                 Case ParameterType.AntennaEvent
 

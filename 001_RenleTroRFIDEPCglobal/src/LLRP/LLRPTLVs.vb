@@ -492,7 +492,7 @@ Partial Public Class C1G2ReadOpSpecResult
   Public ReadOnly Property ReadDataHexString As String
     Get
       ' Throws NullReferenceException if ReadData has been set to Nothing.
-      Return ReadData.ToArray.AsString(EMTYSTR, "")
+      Return ReadData.ToArray.AsString("X4", "")
     End Get
   End Property
 #End Region

@@ -342,6 +342,7 @@ Namespace Communications
                         ' going from then on. The IAsyncResult is not used further.
                         Dim asynchroResult As IAsyncResult = moSocket.BeginReceive(newState._buffer, 0, ReceiveState.BufferSize, 0, AddressOf BeginReceiveCallback, newState)
 
+                        MyBase.OnConnectionStatusChanged(True)
                         Return True
                     Else
                         Return False
@@ -370,6 +371,7 @@ Namespace Communications
 
         Public Overrides Sub Disconnect()
             Try
+                MyBase.OnConnectionStatusChanged(False)
                 moSocket.Shutdown(SocketShutdown.Both)
                 moSocket.Close()
             Catch ex As Exception
