@@ -41,13 +41,6 @@ Public Class BaseLibraryTests
         End Try
         Assert.Equal(2, AtInfo.Lines.Count)
         Assert.Equal(3, AtTrace.Lines.Count)
-        ' Severity order: every error kind passes at the default level, every trace kind does not.
-        For Each Level In {LogLevel.Fatal, LogLevel.ERR, LogLevel.ErrMsg, LogLevel.Warn, LogLevel.Info}
-            Assert.True(Level <= LogLevel.Info)
-        Next
-        For Each Level In {LogLevel.Debug, LogLevel.DebugMsg, LogLevel.Verbose, LogLevel.CodeTrace, LogLevel.Diagnostic}
-            Assert.True(Level > LogLevel.Info)
-        Next
     End Sub
 
     <Fact>

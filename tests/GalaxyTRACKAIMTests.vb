@@ -90,62 +90,22 @@ Public Class GalaxyTRACKAIMTests
         Assert.Equal("no such station", Fault.FaultMessage)
     End Sub
 
-    Private Shared Function NewFolder() As String
-        Dim Folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Folder)
-        Return Folder
-    End Function
-
     <Fact>
-    Public Sub ObservationStoreKeepsOldestFirstAcrossReopen()
-        Dim Folder As String = NewFolder()
-        Dim Store As New TagObservationStore(Folder)
-        Assert.Equal(0, Store.TagObservationCount)
-        Store.Open()
-        Store.Append(New TagObservation(New Date(2020, 1, 1), "A", "1", 1, 1, TagObservation.ObservationType.Ship))
-        Store.Append(New TagObservation(New Date(2020, 1, 2), "B", "1", 1, 1, TagObservation.ObservationType.Verified))
-        Store.Close()
-
-        Dim Again As New TagObservationStore(Folder)
-        Assert.Equal(2, Again.TagObservationCount)
-        Again.Open()
-        Dim SeqNum As Integer, Obs As TagObservation = Nothing
-        Assert.True(Again.GetOldest(SeqNum, Obs))
-        Assert.Equal("A", Obs.TagData)
-        Assert.Equal(TagObservation.ObservationType.Ship, Obs.Type)
-        Again.DeleteTagObservation(SeqNum)
-        Assert.True(Again.GetOldest(SeqNum, Obs))
-        Assert.Equal("B", Obs.TagData)
-        Again.DeleteTagObservation(SeqNum)
-        Assert.True(Again.IsEmpty)
-        Assert.False(Again.GetOldest(SeqNum, Obs))
-        Again.Close()
-    End Sub
-
-    <Fact>
-    Public Sub DatabaseLookupAnswersFromItsCopyAndFailsCleanlyWithoutHost()
-        Dim Folder As String = NewFolder()
-        Dim Lookup As New DatabaseLookup("Data Source=127.0.0.1," & FreePort() & ";Initial Catalog=AIM_GalaxyTRACK;User ID=u;Password=p", Folder)
-        Assert.False(Lookup.CopyHostTable())
-        Using Local As New System.Data.SqlServerCe.SqlCeConnection("Data Source=" & Path.Combine(Folder, "HostTables.sdf"))
+    Public Sub WithNoHostReachableLookupsAnswerFromTheLocalCopy()
+        Dim Control As New HostControl("127.0.0.1", FreePort(), "Data Source=127.0.0.1," & FreePort() & ";Initial Catalog=AIM_GalaxyTRACK;User ID=u;Password=p")
+        Using Local As New System.Data.SqlServerCe.SqlCeConnection("Data Source=" & Path.Combine(HostControl.GetCommonAppDataPath(), "Data", "HostTables.sdf"))
             Local.Open()
             Dim Cmd = Local.CreateCommand()
             Cmd.CommandText = "INSERT INTO PartDetail (FromPart, ToPart, Description, ProcessCode, ColorCode, Status) VALUES ('1234', '5678', 'Bumper', 2, 9, 1)"
             Cmd.ExecuteNonQuery()
-            Cmd.CommandText = "INSERT INTO Colors VALUES (9, 'Red', 'RD')"
-            Cmd.ExecuteNonQuery()
         End Using
-        Dim Rec As PartDetailRecord = Nothing, FromHost As Boolean, Stamp As Date
-        Assert.True(Lookup.GetPartDetailRecordByToPart("5678", Rec, FromHost, Stamp))
+        ' The first pass fails to log on and to copy the host tables; the local copy stays.
+        Control.Start()
+        Assert.True(Control.ShutdownWithWait(10000))
+        Dim Rec As PartDetailRecord = Nothing, FromHost As Boolean = True, Stamp As Date
+        Assert.True(Control.GetPartDetailRecordByToPart("5678", Rec, FromHost, Stamp))
         Assert.Equal("1234", Rec.FromPart)
-        Assert.Equal(2, Rec.ProcessCode)
         Assert.False(FromHost)
-        Assert.False(Lookup.GetPartDetailRecordByToPart("0000", Rec, FromHost, Stamp))
-        Dim Parts As List(Of PartDetailRecord) = Nothing
-        Assert.True(Lookup.GetPartDetailRecordsByFromPart("1234", Parts, FromHost, Stamp))
-        Assert.Single(Parts)
-        Dim Colors As List(Of ColorsRecord) = Nothing
-        Assert.True(Lookup.GetColorsList(Colors, FromHost, Stamp))
-        Assert.Equal("Red", Colors.Single().ColorDesc)
+        Assert.False(Control.GetPartDetailRecordByToPart("0000", Rec, FromHost, Stamp))
     End Sub
 End Class

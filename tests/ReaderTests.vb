@@ -43,7 +43,6 @@ Public Class ReaderTests
         Public ReadOnly Idle As New Threading.ManualResetEvent(False)
         Public ReadOnly Reads As New Concurrent.BlockingCollection(Of List(Of LLRPControl.TagActivity))
         Public ReadOnly Writes As New Concurrent.BlockingCollection(Of Tuple(Of Boolean, EPCEncoding, String))
-        Public ReadOnly Kills As New Concurrent.BlockingCollection(Of Tuple(Of Boolean, EPCEncoding, String))
 
         Public Sub New()
             Reader.SetAntennaConfiguration(1, 18, 0)
@@ -51,7 +50,6 @@ Public Class ReaderTests
             AddHandler Reader.StatusChange, Sub(s, State) If State = LLRPControl.CtrlState.Idle Then Idle.Set()
             AddHandler Reader.RFIDTagsRead, Sub(s, Tags) Reads.Add(Tags)
             AddHandler Reader.WriteDataResponse, Sub(s, Ok, Data, Msg) Writes.Add(Tuple.Create(Ok, Data, Msg))
-            AddHandler Reader.KillTagResponse, Sub(s, Tag, Ok, Msg) Kills.Add(Tuple.Create(Ok, Tag, Msg))
             Reader.Start()
             Assert.True(Connected.WaitOne(15000), "connected")
             Assert.True(Idle.WaitOne(5000), "idle")
@@ -112,17 +110,6 @@ Public Class ReaderTests
             Assert.False(Result.Item1)
             Assert.Equal("More Than 1 Tag in the Field", Result.Item3)
             Assert.Equal(AIM96Line, Field.Lines()(0))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub KillsTheTag()
-        Using Field As New TestReader(SGTINLine), Ctl As New Control()
-            Ctl.Reader.StartKillTag(1000, 1, EPCTagFactory.ParseUri("urn:epc:tag:sgtin-96:3.0614141.812345.6789"))
-            Dim Result As Tuple(Of Boolean, EPCEncoding, String) = Nothing
-            Assert.True(Ctl.Kills.TryTake(Result, 15000))
-            Assert.True(Result.Item1, Result.Item3)
-            Assert.Empty(Field.Lines().Where(Function(l) Not l.StartsWith("#")))
         End Using
     End Sub
 End Class

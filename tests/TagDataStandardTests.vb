@@ -29,12 +29,14 @@ Public Class TagDataStandardTests
 
     Private Class CountingSubFactory
         Inherits NonEPCTagSubFactory
+        Public Claimed As NonEPCTag
         Public Overrides Function Create(ByVal Gen2PC As UShort, ByVal EPCData() As UShort) As NonEPCTag
             Return Create(-1, Gen2PC, EPCData)
         End Function
         Public Overrides Function Create(ByVal NumBits As Integer, ByVal Gen2PC As UShort, ByVal EPCData() As UShort) As NonEPCTag
             If Functions.GetAFIFromPC(Gen2PC) <> &H42 Then Return Nothing
-            Return New NonEPCTag(96, Gen2PC, EPCData)
+            Claimed = New NonEPCTag(96, Gen2PC, EPCData)
+            Return Claimed
         End Function
         Public Overrides Function ParseTagEncodingUri(ByVal Uri As String) As NonEPCTag
             Return Nothing
@@ -57,7 +59,7 @@ Public Class TagDataStandardTests
         NonEPCTagFactory.Register(Factory)
         Try
             Dim Claimed = EPCEncodingFactory.Create(&H3142US, Words("0102030405060708090A0B0C"))
-            Assert.IsType(Of NonEPCTag)(Claimed)
+            Assert.Same(Factory.Claimed, Claimed)
             Dim Unclaimed = EPCEncodingFactory.Create(&H3107US, Words("0102030405060708090A0B0C"))
             Assert.IsType(Of NonEPCTag)(Unclaimed)
             Assert.Equal(96, Unclaimed.NumBits)

@@ -13,9 +13,6 @@ Public NotInheritable Class SqlCeConnection
     Friend ReadOnly Inner As New SqliteConnection()
     Private mConnectionString As String = ""
 
-    Public Sub New()
-    End Sub
-
     Public Sub New(ByVal ConnectionString As String)
         Me.ConnectionString = ConnectionString
     End Sub

@@ -15,7 +15,6 @@ Namespace LLRP
         Public Const SizeOf_UInt16 As UInt16 = 2
         Public Const SizeOf_UInt32 As UInt16 = 4
         Public Const SizeOf_UInt64 As UInt16 = 8
-        Public Const SizeOf_TLVHdr As UInt16 = 4
 
         ' The XML description's words and formats.
         Public Const _YES As String = "Yes"
