@@ -196,10 +196,7 @@ Public Class LLRPTests
 
     <Fact>
     Public Sub LLRPCommTellsTheLinkStatusAndGoesOnAfterAReport()
-        Dim Free As New TcpListener(IPAddress.Loopback, 0)
-        Free.Start()
-        Dim Port As Integer = CType(Free.LocalEndpoint, IPEndPoint).Port
-        Free.Stop()
+        Dim Port As Integer = GalaxyTRACKAIMTests.FreePort()
         Dim TagFile As String = IO.Path.GetTempFileName()
         Using New LLRPReader.ReaderServer(TagFile, Port)
             Dim Comm As New LLRPComm()
