@@ -126,7 +126,7 @@ Partial Public Class C1G2BlockWrite
     Dim Octet As Byte = br.ReadByte
     ' The memory bank is the top two bits of the shared byte: &HC0 gives 3 and &H40 gives 1.
     Me.MemoryBank = CType(Octet >> 6 And &H3, C1G2MemoryBank)
-    Me.Reserved = Octet >> 4 And &HF
+    Me.Reserved = Octet And &H3F
     Me.WordPointer = br.ReadUInt16()
     Me.WriteData = br.ReadListOfUInt16()
   End Sub
@@ -141,7 +141,7 @@ Partial Public Class C1G2BlockWrite
     ' Only the low two bits of MemoryBank are kept and moved to bits 7 and 6, so bank 2 becomes
     ' &H80.
     ByteField = ByteField Or CType(MemoryBank And &H3, Byte) << 6
-    ByteField = ByteField Or (Me.Reserved And &HF) << 4
+    ByteField = ByteField Or (Me.Reserved And &H3F)
     bw.Write(ByteField)
     bw.Write(Me.WordPointer)
     bw.Write(Me.WriteData)
