@@ -73,8 +73,8 @@ Namespace LLRP
 			' TruncateAction is the top two bits (6-7) of the flag byte.
 			Me.TruncateAction = CType(((b >> 6) _
 							And &H3), C1G2TruncateAction)
-			Me.Reserved = CType(((b >> 3) _
-							And &H1F), Byte)
+			Me.Reserved = CType((b _
+							And &H3F), Byte)
 			' Whatever the flag byte leaves of DataSize belongs to the subparameters.
 			Dim DataBytes As UInt16 = (DataSize - CType((br.Position - StartPos), UInt16))
 			Me.SubParameters = ParameterFactory.ParseAll(br, DataBytes)
@@ -90,8 +90,8 @@ Namespace LLRP
 						Or ((CType(Me.TruncateAction, Byte) _
 								And &H3) << 6)), Byte)
 			b = CType((b _
-						Or ((Me.Reserved _
-								And &H1F) << 3)), Byte)
+						Or (Me.Reserved _
+								And &H3F)), Byte)
 			bw.Write(b)
 			bw.Write(Me.SubParameters)
 		End Sub
