@@ -73,7 +73,7 @@ Namespace LLRP
 			Dim b As Byte = br.ReadByte
 			Me.TagInventoryStateAware = Misc.TestBit(b, &H7)
 			Me.Reserved = CType(((b >> 3) _
-							And &H1F), Byte)
+							And &HF), Byte)
 			' The subparameters get DataSize minus what the flag byte consumed. A DataSize of 10
 			' leaves 9.
 			Dim DataBytes As UInt16 = (DataSize - CType((br.Position - StartPos), UInt16))
@@ -88,7 +88,7 @@ Namespace LLRP
 			Misc.SetBit(b, &H7, Me.TagInventoryStateAware)
 			b = CType((b _
 						Or ((Me.Reserved _
-								And &H1F) << 3)), Byte)
+								And &HF) << 3)), Byte)
 			bw.Write(b)
 			' The subparameters must follow the flag byte to match the parse order.
 			bw.Write(Me.SubParameters)
