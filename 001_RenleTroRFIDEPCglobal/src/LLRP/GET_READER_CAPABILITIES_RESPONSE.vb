@@ -49,7 +49,7 @@ Public Class GET_READER_CAPABILITIES_RESPONSE
         Get
             ' The status size plus every sub parameter's encoded size. LLRPStatus must be set
             ' before this is read.
-            Return CType(Misc.SizeOf(Me.LLRPStatus) + Misc.SizeOf(Of Parameter)(Me.SubParameters), UInt16)
+            Return CType(Misc.SizeOf(Me.LLRPStatus) + Misc.SizeOf(Of Parameter)(Me.SubParameters), UInt32)
         End Get
     End Property
 
