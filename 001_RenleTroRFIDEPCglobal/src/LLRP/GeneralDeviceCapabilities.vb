@@ -94,7 +94,7 @@ Namespace LLRP
       ' positions, so both places must change together.
       CanSetAntennaProperties = Misc.TestBit(b3b2b1b0, 15)
       HasUTCClockCapability = Misc.TestBit(b3b2b1b0, 14)
-      Reserved = CUShort((b3b2b1b0 >> 0) And &HFFFC)
+      Reserved = CUShort((b3b2b1b0 >> 0) And &H3FFF)
       DeviceManufacturerName = br.ReadUInt32()
       ModelName = br.ReadUInt32()
       ReaderFirmwareVersion = br.ReadString()
@@ -113,7 +113,7 @@ Namespace LLRP
       Dim b3b2b1b0 As UInt16 = 0
       Misc.SetBit(b3b2b1b0, 15, CanSetAntennaProperties)
       Misc.SetBit(b3b2b1b0, 14, HasUTCClockCapability)
-      b3b2b1b0 = b3b2b1b0 Or CUShort((Reserved And &HFFFC) << 0)
+      b3b2b1b0 = b3b2b1b0 Or CUShort((Reserved And &H3FFF) << 0)
       bw.Write(b3b2b1b0)
       bw.Write(DeviceManufacturerName)
       bw.Write(ModelName)
