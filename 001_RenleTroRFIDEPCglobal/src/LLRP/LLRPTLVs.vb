@@ -178,7 +178,7 @@ Partial Public Class C1G2EPCMemorySelector
     ' selector encodes its flags back to the same positions.
     Me.EnableCRC = Misc.TestBit(Octet, 7)
     Me.EnablePCBits = Misc.TestBit(Octet, 6)
-    Me.Reserved = Octet >> 4 And &HF
+    Me.Reserved = Octet >> 4 And &H3
   End Sub
 
   ''' <summary>Encode the content of this object into the specified binary stream.</summary>
@@ -189,7 +189,7 @@ Partial Public Class C1G2EPCMemorySelector
     Dim Octet As Byte = 0
     Misc.SetBit(Octet, 7, EnableCRC)
     Misc.SetBit(Octet, 6, EnablePCBits)
-    Octet = Octet Or (Me.Reserved And &HF) << 4
+    Octet = Octet Or (Me.Reserved And &H3) << 4
     bw.Write(Octet)
   End Sub
 
