@@ -23,7 +23,7 @@ Namespace LLRP
         ''' <remarks></remarks>
         Function MicrosecondsToTimestamp(ByVal Microseconds As UInt64) As DateTime
             'Timestamps to/from wire (microseconds) are offsets to this datestamp.
-            Dim EPCUTCTimestampEpoch As DateTime = New Date(2005, 1, 1, 0, 0, 0, System.DateTimeKind.Local)
+            Dim EPCUTCTimestampEpoch As DateTime = New Date(2005, 1, 1, 0, 0, 0, System.DateTimeKind.Utc)
 
             Dim ms As Double = CType(Microseconds / 1000, Double) 'convert from long int to double milliseconds
             Return EPCUTCTimestampEpoch.AddMilliseconds(ms)
