@@ -60,8 +60,8 @@ Public Class Protocol
 
 	Public Sub Disconnect()
 		If Not mConnector Is Nothing Then
+			RemoveHandler mConnector.DataRx, AddressOf OnDataRx
 			If mConnector.IsConnected Then
-				RemoveHandler mConnector.DataRx, AddressOf OnDataRx
 				mConnector.Disconnect()
 			End If
 		End If
@@ -107,7 +107,7 @@ Public Class Protocol
 			mUnparsed = br.ReadByteArray(CUInt(br.BytesRemaining))
 
 		Catch ex As Exception
-			mUnparsed = ArrayEx.Clone(Data)
+			mUnparsed = ArrayEx.Concat(mUnparsed, mUnparsed.Length, Data, DataLen)
 			AppLogger.LogMsg(LogLevel.Warning, "FrameParseFailed", ex)
 		End Try
 
