@@ -379,7 +379,7 @@ Namespace LLRP
 			Get
 				' The body length is the status plus every sub-parameter, and it has to agree with
 				' what EncodeDataInto writes.
-				Return CUShort(Misc.SizeOf(LLRPStatus) + Misc.SizeOf(Of Parameter)(SubParameters))
+				Return CUInt(Misc.SizeOf(LLRPStatus) + Misc.SizeOf(Of Parameter)(SubParameters))
 			End Get
 		End Property
 		
@@ -932,7 +932,7 @@ Namespace LLRP
 			Get
 				' The body length is the status plus all access-spec parameters, matching the two
 				' writes in EncodeDataInto.
-				Return CUShort(Misc.SizeOf(LLRPStatus) + Misc.SizeOf(Of Parameter)(SubParameters))
+				Return CUInt(Misc.SizeOf(LLRPStatus) + Misc.SizeOf(Of Parameter)(SubParameters))
 			End Get
 		End Property
 		
