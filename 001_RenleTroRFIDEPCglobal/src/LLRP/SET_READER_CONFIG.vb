@@ -69,7 +69,7 @@ Namespace LLRP
             'Parse the body fields
             Buffer = br.ReadByte
             Me.ResetToFactoryDefault = TestBit(Buffer, 7)
-            Me.Reserved = (Buffer >> 1) And &H7F
+            Me.Reserved = Buffer And &H7F
 
             Dim BytesParsed As UInt32 = br.Position - start
             Dim ParamLength As UInt32 = DataSize - BytesParsed
@@ -82,7 +82,7 @@ Namespace LLRP
             'Write the body data
             Buffer = 0
             SetBit(Buffer, 7, Me.ResetToFactoryDefault)
-            Buffer = Buffer Or ((Me.Reserved And &H7F) << 1)
+            Buffer = Buffer Or (Me.Reserved And &H7F)
             bw.Write(Buffer)
 
             'Write the subparameters
