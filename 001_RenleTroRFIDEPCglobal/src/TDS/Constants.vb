@@ -22,7 +22,7 @@ Namespace TDS
         Public Const TIDAllocClassId As Byte = &HE2
 
         ''' <summary>EPCglobal TID allocation class identifier data</summary>
-        Public Const TIDAllocClassIdData As UInteger = &HE200000UI
+        Public Const TIDAllocClassIdData As UInteger = &HE2000000UI
 
         ''' <summary>Bit mask for the EPCglobal TID allocation class identifier stored in the upper 8 bits</summary>
         Public Const TIDAllocClassIdMask As UInteger = &HFF000000UI
