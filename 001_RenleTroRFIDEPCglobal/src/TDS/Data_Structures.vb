@@ -235,7 +235,7 @@ Namespace TDS
 		If m.Success Then
 			' In urn:epc:tag:<type>:3.0614141.X, index 4 holds the dotted field list 3.0614141.X.
 			Dim Fields() As String = Uri.Split(":"c)
-			Dim Parts() As String = Fields(4).Split("."c)
+			Dim Parts() As String = Fields(4).Split(New Char() {"."c}, 3)
 
 			Dim FilterValue As Byte = CByte(Parts(0))
 			' The partition comes from how many digits the prefix has as written, leading zeros
@@ -1246,7 +1246,7 @@ End Class
 		' Parse Uri using the m object for the match.
 		If m.Success Then
 			Dim Fields() As String = Uri.Split(":"c)
-			Dim Parts() As String = Fields(4).Split("."c)
+			Dim Parts() As String = Fields(4).Split(New Char() {"."c}, 4)
 
 			Dim FilterValue As Byte = CByte(Parts(0))
 			' The partition is taken from the prefix digit count through LookupPartitionValue, so
