@@ -124,8 +124,8 @@ Namespace TDS
         End Function
         '<summary>Create a new tag from the given data components</summary>
         Public Overloads Shared Function Create(ByVal Gen2PC As UInt16, ByVal EPCData() As UInt16) As EPCTag
-            Dim NumBits As Integer = CInt(Gen2PC)
-            Return New EPCTag(NumBits, EPCData)
+            Dim NumBits As Integer = Functions.GetNumWordsFromPC(Gen2PC) * 16
+            Return New EPCTag(NumBits, Gen2PC, EPCData)
         End Function
         '<summary>Non-throwing version of Create</summary>
         Public Overloads Shared Function TryCreate(ByVal Gen2PC As UInt16, ByVal EPCData() As UInt16, ByRef Tag As EPCTag) As Boolean
