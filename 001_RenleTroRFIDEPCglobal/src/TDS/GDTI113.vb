@@ -83,10 +83,10 @@ Namespace TDS
             Get
                 ' The allowed maximum follows the current partition, so a prefix valid under one
                 ' partition may be out of range under another.
-                Return GetEPCField("CompanyPrefix", 98, 20 - CompanyPrefixNumBits, 0, MaxCompanyPrefix)
+                Return GetEPCField("CompanyPrefix", 98, CompanyPrefixNumBits, 0, MaxCompanyPrefix)
             End Get
             Set(ByVal Value As ULong)
-                SetEPCField("CompanyPrefix", 98, 20 - CompanyPrefixNumBits, 0, MaxCompanyPrefix, Value)
+                SetEPCField("CompanyPrefix", 98, CompanyPrefixNumBits, 0, MaxCompanyPrefix, Value)
             End Set
         End Property 'CompanyPrefix
 
@@ -96,10 +96,10 @@ Namespace TDS
         Public Property DocumentType() As ULong
             Get
                 ' As with CompanyPrefix, the allowed maximum changes with the partition.
-                Return GetEPCField("DocumentType", 98 - CompanyPrefixNumBits, 20, 0, MaxDocumentType)
+                Return GetEPCField("DocumentType", 98 - CompanyPrefixNumBits, DocumentTypeNumBits, 0, MaxDocumentType)
             End Get
             Set(ByVal Value As ULong)
-                SetEPCField("DocumentType", 98 - CompanyPrefixNumBits, 20, 0, MaxDocumentType, Value)
+                SetEPCField("DocumentType", 98 - CompanyPrefixNumBits, DocumentTypeNumBits, 0, MaxDocumentType, Value)
             End Set
         End Property 'DocumentType
 
@@ -284,8 +284,8 @@ Namespace TDS
 
                 FilterValue = CByte(fields(0))
                 ' The partition comes from the digit count of the company prefix text before
-                ' conversion, so leading zeros count toward it. A prefix longer than 12 digits
-                ' makes 12 minus the length negative, and CByte throws OverflowException.
+                ' conversion, so leading zeros count toward it. A prefix shorter than 6 digits
+                ' makes the length minus 6 negative, and CByte throws OverflowException.
                 PartitionValue = LookupPartitionValue(fields(1).Length)
                 CompanyPrefix = CULng(fields(1))
 
@@ -452,7 +452,7 @@ Namespace TDS
         End Sub 'VerifyPartitionValueIsInRange
 
         Protected Shared Function LookupPartitionValue(ByVal CompanyPrefixLength As Integer) As Byte
-            Return CByte(12 - CompanyPrefixLength)
+            Return CByte(CompanyPrefixLength - 6)
         End Function 'LookupPartitionValue
 
 #End Region 'Internals
@@ -469,7 +469,7 @@ Namespace TDS
         ''' </summary>
         Shared Sub New()
             ' Initialize Company Prefix bit length lookup table
-            CompanyPrefixNumBitsTable = New Integer(6) {24 + 4, 27 + 3, 30 + 2, 34 + 1, 37 + 0, 40 + -1, 40 + -2}
+            CompanyPrefixNumBitsTable = New Integer(6) {24 + 4, 27 + 3, 30 + 2, 34 + 1, 37 + 0, 40 + -1, 40 + 0}
             ' Initialize Company Prefix digit length lookup table
             CompanyPrefixLengthTable = New Integer(6) {6, 7, 8, 9, 10, 11, 12}
             Return
