@@ -168,7 +168,7 @@ Namespace TDS
 		End Function
 
 		Public Shared Shadows Function ParseEPCTagUri(ByVal Uri As String) As EPCTag
-			If Regex.Match(Uri, "urn:epc:tag:gdti-96:(\d+)\.(\d+)\.(\d+)\.(\d+)").Success Then
+			If Regex.Match(Uri, "urn:epc:tag:gdti-96:(\d+)\.(\d+)\.(\d*)\.(\d+)").Success Then
 				Dim Tokens As String() = Uri.Split(New Char() {":"c})
 				Dim Fields As String() = Tokens(4).Split(New Char() {"."c})
 
