@@ -51,10 +51,10 @@ Namespace TDS
     Public Property FilterValue() As Byte
         Get
             ' A 3-bit field, so the stored value is 0-7.
-            Return CByte(Me.GetEPCField("filter", 0, 3, System.UInt64.MinValue, System.Byte.MaxValue))
+            Return CByte(Me.GetEPCField("filter", 8, 3, System.UInt64.MinValue, System.Byte.MaxValue))
         End Get
         Set(ByVal value As Byte)
-            Me.SetEPCField("filter", 0, 3, System.UInt64.MinValue, System.Byte.MaxValue, CULng(value))
+            Me.SetEPCField("filter", 8, 3, System.UInt64.MinValue, System.Byte.MaxValue, CULng(value))
         End Set
     End Property
 
@@ -84,10 +84,10 @@ Namespace TDS
     Public Property CompanyPrefix() As ULong
         Get
             ' Width and maximum are recomputed from the current partition on every access.
-            Return Me.GetEPCField("Company Prefix", 14, 38 - Me.CompanyPrefixNumBits, 0UL, Me.MaxCompanyPrefix)
+            Return Me.GetEPCField("Company Prefix", 14, Me.CompanyPrefixNumBits, 0UL, Me.MaxCompanyPrefix)
         End Get
         Set(ByVal value As ULong)
-            Me.SetEPCField("Company Prefix", 14, 38 - Me.CompanyPrefixNumBits, 0UL, Me.MaxCompanyPrefix, value)
+            Me.SetEPCField("Company Prefix", 14, Me.CompanyPrefixNumBits, 0UL, Me.MaxCompanyPrefix, value)
         End Set
     End Property
 
@@ -96,10 +96,10 @@ Namespace TDS
     ''' </summary>
     Public Property IndividualAssetReference() As String
         Get
-            Return Me.GetEPCField("Individual Asset Reference", 38 - Me.CompanyPrefixNumBits, 0, Integer.MaxValue, AddressOf Me.DecodeIndividualAssetReference)
+            Return Me.GetEPCField("Individual Asset Reference", 14 + Me.CompanyPrefixNumBits, 0, Integer.MaxValue, AddressOf Me.DecodeIndividualAssetReference)
         End Get
         Set(ByVal value As String)
-            Me.SetEPCField("Individual Asset Reference", 38 - Me.CompanyPrefixNumBits, 0, Integer.MaxValue, AddressOf Me.EncodeIndividualAssetReference, value)
+            Me.SetEPCField("Individual Asset Reference", 14 + Me.CompanyPrefixNumBits, 0, Integer.MaxValue, AddressOf Me.EncodeIndividualAssetReference, value)
         End Set
     End Property
 
@@ -209,7 +209,7 @@ Namespace TDS
         ' The third dot-separated part must be "filter/prefix/reference". The filter is a single
         ' digit 0-7, the prefix is 6-12 digits, and the reference contains no slash.
         If System.Text.RegularExpressions.Regex.Match(Uri, "^[^.]+\.[^.]+\.[0-7]/\d{6,12}/[^/]+$").Success Then
-            Dim UriParts() As String = Uri.Split(New Char() {"."c})
+            Dim UriParts() As String = Uri.Split(New Char() {"."c}, 3)
             Dim GS1CompanyPrefixParts() As String = UriParts(2).Split(New Char() {"/"c})
             ' The regex allows only one digit 0-7 here, so CByte cannot overflow.
             Dim FilterValue As Byte = CByte(GS1CompanyPrefixParts(0))
