@@ -381,8 +381,8 @@ Namespace TDS
                 Dim partition As Byte = LookupPartitionValue(pureAssetIdSplit(1).Length)
                 ' CULng drops leading zeros; the digit count that matters has already been
                 ' captured in the partition.
-                Dim company As ULong = CULng(pureAssetIdSplit(2))
-                Dim item As ULong = CULng(pureAssetIdSplit(3))
+                Dim company As ULong = CULng(pureAssetIdSplit(1))
+                Dim item As ULong = CULng(pureAssetIdSplit(2))
                 ' Going through the public constructor applies the setters' range limits to the
                 ' parsed values.
                 Return New GIAI96(filter, _
