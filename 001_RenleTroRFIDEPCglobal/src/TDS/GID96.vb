@@ -92,7 +92,7 @@ Public Class GID96
         ' Any scheme name passes this pattern and the result is always a GID96; only the last
         ' colon-separated part is read, as three dot-separated numbers, e.g.
         ' "urn:epc:tag:x:5.12.300" gives 5, 12 and 300.
-        If Regex.Match(Uri, "^urn:epc:tag:[a-z,0-9,-]+:(\d*.){2}\d*$").Success Then
+        If Regex.Match(Uri, "^urn:epc:tag:[a-z,0-9,-]+:(\d*\.){2}\d*$").Success Then
             Dim t() As String = Uri.Split(":"c)
             Dim v() As String = t(t.Length - 1).Split("."c)
             Dim p1, p2, p3 As ULong
@@ -114,7 +114,7 @@ Public Class GID96
 #Region "Overrides"
     Protected Overrides ReadOnly Property _EncodingScheme() As String
         Get
-            Return "TagEncodingNotSupported"
+            Return "gid-96"
         End Get
     End Property
 
