@@ -90,19 +90,19 @@ Public Class GSRN96
 
     Public Property CompanyPrefix() As ULong
         Get
-            ' The offset is recomputed from the current partition on every access, so reads and
+            ' The width is recomputed from the current partition on every access, so reads and
             ' writes follow whatever PartitionValue holds at that moment.
             Return GetEPCField(CompanyPrefixStr, _
                                CompanyPrefixWordOffset, _
-                               CompanyPrefixBitOffset - CompanyPrefixNumBits, _
-                               MaxCoderBits, _
+                               CompanyPrefixBitOffset, _
+                               CompanyPrefixNumBits, _
                                MaxCompanyPrefix)
         End Get
         Set(ByVal value As ULong)
             SetEPCField(CompanyPrefixStr, _
                         CompanyPrefixWordOffset, _
-                        CompanyPrefixBitOffset - CompanyPrefixNumBits, _
-                        MaxCoderBits, _
+                        CompanyPrefixBitOffset, _
+                        CompanyPrefixNumBits, _
                         MaxCompanyPrefix, _
                         value)
         End Set
@@ -113,16 +113,16 @@ Public Class GSRN96
             ' Like the company prefix, the position depends on the partition. The maximum shrinks
             ' as the prefix grows.
             Return GetEPCField(ServiceReferenceStr, _
-                               ServiceReferenceWordOffset - CompanyPrefixNumBits, _
-                               ServiceReferenceBitOffset, _
-                               MaxCoderBits, _
+                               ServiceReferenceWordOffset + (CompanyPrefixBitOffset + CompanyPrefixNumBits) \ 16, _
+                               ServiceReferenceBitOffset + (CompanyPrefixBitOffset + CompanyPrefixNumBits) Mod 16, _
+                               ServiceReferenceNumBits, _
                                MaxServiceReference)
         End Get
         Set(ByVal value As ULong)
             SetEPCField(ServiceReferenceStr, _
-                        ServiceReferenceWordOffset - CompanyPrefixNumBits, _
-                        ServiceReferenceBitOffset, _
-                        MaxCoderBits, _
+                        ServiceReferenceWordOffset + (CompanyPrefixBitOffset + CompanyPrefixNumBits) \ 16, _
+                        ServiceReferenceBitOffset + (CompanyPrefixBitOffset + CompanyPrefixNumBits) Mod 16, _
+                        ServiceReferenceNumBits, _
                         MaxServiceReference, _
                         value)
         End Set
