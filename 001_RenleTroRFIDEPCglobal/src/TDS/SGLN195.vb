@@ -157,10 +157,10 @@ Namespace TDS
         ''' <returns></returns>
         Public Property LocationReference() As ULong
             Get
-                Return GetEPCField(EncodingField.LocationReference, EncodingBitLength - 1 - CompanyPrefixNumBits, EncodingBitLength - 1, 0, MaxLocationReference)
+                Return GetEPCField(EncodingField.LocationReference, EncodingBitLength - 1 - CompanyPrefixNumBits, EncodingBitLength - CompanyPrefixNumBits - LocationReferenceNumBits, 0, MaxLocationReference)
             End Get
             Set(ByVal Value As ULong)
-                SetEPCField(EncodingField.LocationReference, EncodingBitLength - 1 - CompanyPrefixNumBits, EncodingBitLength - 1, 0, MaxLocationReference, Value)
+                SetEPCField(EncodingField.LocationReference, EncodingBitLength - 1 - CompanyPrefixNumBits, EncodingBitLength - CompanyPrefixNumBits - LocationReferenceNumBits, 0, MaxLocationReference, Value)
             End Set
         End Property
 
@@ -493,7 +493,7 @@ Namespace TDS
         ''' 
         Public Shared Function DecodeExtensionComponent(ByVal EncodedExtensionComponent As Byte()) As String
 
-            Dim result As String = DecodeGS1Alphanum(EncodedExtensionComponent)
+            Dim result As String
 
             Try
                 result = DecodeGS1Alphanum(EncodedExtensionComponent)
