@@ -73,20 +73,20 @@ Namespace TDS
 
         Public Property CompanyPrefix() As ULong
             Get
-                ' The width comes from the current partition, e.g. partition 5 gives 44 - 24 = 20.
-                CompanyPrefix = GetEPCField(EPCField.CompanyPrefix, 89, CompanyPrefixNumBitsBase - CompanyPrefixNumBits, 58, MaxCompanyPrefix)
+                ' The width comes from the current partition, e.g. partition 5 gives 24.
+                CompanyPrefix = GetEPCField(EPCField.CompanyPrefix, 89, CompanyPrefixNumBits, 58, MaxCompanyPrefix)
             End Get
             Set(ByVal value As ULong)
-                SetEPCField(EPCField.CompanyPrefix, 89, CompanyPrefixNumBitsBase - CompanyPrefixNumBits, 58, MaxCompanyPrefix, value)
+                SetEPCField(EPCField.CompanyPrefix, 89, CompanyPrefixNumBits, 58, MaxCompanyPrefix, value)
             End Set
         End Property
 
         Public Property ItemReference() As ULong
             Get
-                ItemReference = GetEPCField(EPCField.ItemReference, CompanyPrefixNumBitsBase - CompanyPrefixNumBits, 89, 58, MaxItemReference)
+                ItemReference = GetEPCField(EPCField.ItemReference, 89 + CompanyPrefixNumBits, CompanyPrefixNumBitsBase - CompanyPrefixNumBits, 58, MaxItemReference)
             End Get
             Set(ByVal value As ULong)
-                SetEPCField(EPCField.ItemReference, CompanyPrefixNumBitsBase - CompanyPrefixNumBits, 89, 58, MaxItemReference, value)
+                SetEPCField(EPCField.ItemReference, 89 + CompanyPrefixNumBits, CompanyPrefixNumBitsBase - CompanyPrefixNumBits, 58, MaxItemReference, value)
             End Set
         End Property
 
@@ -196,7 +196,7 @@ Namespace TDS
         Protected Shared Sub ThrowUriInvalidEx(ByVal EncodingScheme As String, ByVal Uri As String)
             Dim ex As Exception
 
-            ex = New ArgumentException(Uri, String.Format(Resources._o_Does_not_appear_to_be_a_valid__0__EPC_URI, Uri, EncodingScheme))
+            ex = New ArgumentException(String.Format(Resources._o_Does_not_appear_to_be_a_valid__0__EPC_URI, Uri, EncodingScheme), Uri)
             Throw ex
         End Sub
 
