@@ -18,7 +18,7 @@ Public Class AIM96
 	
 	Public Const UriRegexPatternPrefix As String = "urn:mellelio:tag:aim-96:"
 	
-	Private Const RegexPattern_FilterValue As String = "[0-3]"
+	Private Const RegexPattern_FilterValue As String = "[0-2]"
 	Private Const RegexPattern_ProcCode As String = "[0-7]"
 	Private Const RegexPattern_PaintCount As String = "([0-9]|[1-2][0-9]|3[0-1])"
 	Private Const RegexPattern_PartNumber As String = "[0-9]{4,9}"
@@ -598,6 +598,9 @@ Public Class AIM96
 		End If
 		
 		Dim Afi As Byte = Functions.GetAFIFromPC(Gen2PC)
+		If Afi < &h08 OrElse &h0A < Afi Then
+			Return False
+		End If
 		Try
 			Dim FilterValue As FilterValues = AFIToFilterValue(Afi)
 		Catch ex As Exception
@@ -686,9 +689,9 @@ Public Class AIM96
 		
 		DayCount = EncodedMfrDate And &h01FF
 		
-		' Rejects day 366 outside leap years, and any larger value the 9 bits can hold (up to
-		' 511).
-		If DayCount > CInt(IIf(Date.IsLeapYear(Year),366,365)) Then
+		' Rejects day zero, day 366 outside leap years, and any larger value the 9 bits can hold
+		' (up to 511).
+		If DayCount < 1 OrElse DayCount > CInt(IIf(Date.IsLeapYear(Year),366,365)) Then
 			Throw New EPCFieldInvalidException( _
 					AIM96.EncodingScheme, _
 					"Manufacture Date Encoding", _
