@@ -37,7 +37,7 @@ Namespace My
         Public ReadOnly Property AssemblyName() As String
             Get
                 Dim RetVal As String = AppDomain.CurrentDomain.FriendlyName
-                RetVal = RetVal.Substring(0, RetVal.IndexOf(CChar(".")))
+                RetVal = Path.GetFileNameWithoutExtension(RetVal)
                 Return RetVal
             End Get
         End Property
