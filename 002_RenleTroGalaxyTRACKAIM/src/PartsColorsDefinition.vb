@@ -18,16 +18,16 @@ Public Class PartDetailRecord
    <XmlElement(Order:=2, IsNullable:=True)> _
    Public Description As String
 
-   <XmlElement(Order:=3, IsNullable:=True)> _
+   <XmlElement(Order:=3)> _
    Public ProcessCode As Integer
 
-   <XmlElement(Order:=4, IsNullable:=True)> _
+   <XmlElement(Order:=4)> _
    Public ColorCode As Integer
 
-   <XmlElement(Order:=5, IsNullable:=True)> _
+   <XmlElement(Order:=5)> _
    Public Status As Integer
 
-   <XmlElement(Order:=6, IsNullable:=True)> _
+   <XmlElement(Order:=6)> _
    Public Timestamp As Date
 
    <XmlElement(Order:=7, IsNullable:=True)> _
@@ -48,10 +48,11 @@ Public Class PartDetailRecord
          End If
 
          Using ms As New IO.MemoryStream(img)
-            Dim bmp As New Drawing.Bitmap(CType(ms, IO.Stream))
-            ' The copy made through the GDI bitmap handle does not depend on the stream, which
-            ' is closed at the end of the Using block.
-            Image = Drawing.Image.FromHbitmap(bmp.GetHbitmap)
+            Using bmp As New Drawing.Bitmap(CType(ms, IO.Stream))
+               ' The copy does not depend on the stream, which is closed at the end of the Using
+               ' block.
+               Image = New Drawing.Bitmap(bmp)
+            End Using
          End Using
       End If
    End Sub
