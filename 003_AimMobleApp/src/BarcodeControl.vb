@@ -17,6 +17,7 @@ Public Class BarcodeControl
             Return False
         End If
 
+        Dim initialized As Boolean = False
         Try
             ' Get an instance of the Default device (usually Imager / Laser).
             Dim oDevice As Symbol.Barcode2.Device = Symbol.Barcode2.Devices.SupportedDevices(0)
@@ -38,6 +39,7 @@ Public Class BarcodeControl
             End Select
             ' Called after the Select so whichever reader setting was changed gets applied.
             myBarcode2.Config.Reader.Set()
+            initialized = True
         Catch ex As Symbol.Barcode2.OperationFailureException
             MessageBox.Show("Init Barcode" + ControlChars.Lf + "Operation Failure" + ControlChars.Lf + _
                             ex.Message + ControlChars.Lf + "Result = " + ex.Result.ToString())
@@ -48,6 +50,12 @@ Public Class BarcodeControl
         Catch ex As Symbol.Barcode2.InvalidIndexerException
             MessageBox.Show("Init Barcode" + ControlChars.Lf + "Invalid Indexer" + ControlChars.Lf + ex.Message)
             Return False
+        Finally
+            If Not initialized AndAlso Not (myBarcode2 Is Nothing) Then
+                Dim failedBarcode As Symbol.Barcode2.Barcode2 = myBarcode2
+                myBarcode2 = Nothing
+                failedBarcode.Dispose()
+            End If
         End Try
 
         Return True
