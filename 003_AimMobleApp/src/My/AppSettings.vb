@@ -250,6 +250,7 @@ Namespace My
                 File.Move(TempFile, Me.mPath)
                 Return True
             End If
+            File.Delete(TempFile)
             Return False
         End Function
 
@@ -262,34 +263,35 @@ Namespace My
             Try
                 ' This writes a UTF-8 file with one root element named after the namespace and one
                 ' child per setting. The element names must match those read in ParseSettings.
-                Dim XmlTextWriter As XmlTextWriter = New XmlTextWriter(FilePath, Encoding.UTF8)
-                XmlTextWriter.WriteStartDocument()
+                Using XmlTextWriter As XmlTextWriter = New XmlTextWriter(FilePath, Encoding.UTF8)
+                    XmlTextWriter.WriteStartDocument()
 
-                XmlTextWriter.WriteStartElement(Me.mAppNamespace)
-                '<Needed by VDoor>
-                XmlTextWriter.WriteElementString("LicenseKey", Me.mLicenseKey)
-                XmlTextWriter.WriteElementString("EnabledAntennas", Me.mEnabledAntennas)
-                ' Numbers are written with ToString and read back with Parse, and both use the
-                ' current culture. The decimal separator must therefore match between write and
-                ' read.
-                XmlTextWriter.WriteElementString("InventoryTxPower_dBm", Me.mInventoryTxPower_dBm.ToString)
-                XmlTextWriter.WriteElementString("InitTxPower_dBm", Me.mInitTxPower_dBm.ToString)
-                XmlTextWriter.WriteElementString("InstalledResourceCode", Me.mInstalledResourceCode)
-                '</Needed by VDoor>
-                '<Needed by PSP>
-                XmlTextWriter.WriteElementString("HostDBConnectionString", Me.mHostDBConnectionString)
-                XmlTextWriter.WriteElementString("HostIPAdrs", Me.mHostIPAdrs)
-                XmlTextWriter.WriteElementString("HostPort", Me.mHostPort.ToString)
-                XmlTextWriter.WriteElementString("PlantCode", Me.mPlantCode.ToString)
-                XmlTextWriter.WriteElementString("StationID", Me.mStationID.ToString)
-                '</Needed by PSP>
-                'For debugging purposes
-                XmlTextWriter.WriteElementString("VerboseLogging", Me.mVerboseLogging.ToString)
-                XmlTextWriter.WriteElementString("SettingsUpgraded", Me.mSettingsUpgraded.ToString)
-                XmlTextWriter.WriteEndElement()
+                    XmlTextWriter.WriteStartElement(Me.mAppNamespace)
+                    '<Needed by VDoor>
+                    XmlTextWriter.WriteElementString("LicenseKey", Me.mLicenseKey)
+                    XmlTextWriter.WriteElementString("EnabledAntennas", Me.mEnabledAntennas)
+                    ' Numbers are written with ToString and read back with Parse, and both use the
+                    ' current culture. The decimal separator must therefore match between write and
+                    ' read.
+                    XmlTextWriter.WriteElementString("InventoryTxPower_dBm", Me.mInventoryTxPower_dBm.ToString)
+                    XmlTextWriter.WriteElementString("InitTxPower_dBm", Me.mInitTxPower_dBm.ToString)
+                    XmlTextWriter.WriteElementString("InstalledResourceCode", Me.mInstalledResourceCode)
+                    '</Needed by VDoor>
+                    '<Needed by PSP>
+                    XmlTextWriter.WriteElementString("HostDBConnectionString", Me.mHostDBConnectionString)
+                    XmlTextWriter.WriteElementString("HostIPAdrs", Me.mHostIPAdrs)
+                    XmlTextWriter.WriteElementString("HostPort", Me.mHostPort.ToString)
+                    XmlTextWriter.WriteElementString("PlantCode", Me.mPlantCode.ToString)
+                    XmlTextWriter.WriteElementString("StationID", Me.mStationID.ToString)
+                    '</Needed by PSP>
+                    'For debugging purposes
+                    XmlTextWriter.WriteElementString("VerboseLogging", Me.mVerboseLogging.ToString)
+                    XmlTextWriter.WriteElementString("SettingsUpgraded", Me.mSettingsUpgraded.ToString)
+                    XmlTextWriter.WriteEndElement()
 
-                XmlTextWriter.WriteEndDocument()
-                XmlTextWriter.Close()
+                    XmlTextWriter.WriteEndDocument()
+                    XmlTextWriter.Close()
+                End Using
                 Return True
             Catch ex As Exception
                 Return False
