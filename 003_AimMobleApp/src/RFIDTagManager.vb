@@ -60,7 +60,9 @@ Public Class RFIDTagManager
     Public Function Remove(TagId As String) As Boolean
         Dim fnReturn As Boolean = False
         Try
-            fnReturn = mTagList.Remove(TagId)
+            SyncLock mLockObj
+                fnReturn = mTagList.Remove(TagId)
+            End SyncLock
         Catch ex As Exception
             RenleTro.Logger.AppLogger.LogMsg(RenleTro.Logger.LogLevel.non_critical_error, "Error in RFIDTagManager.Remove: {0}", ex.ToString)
         End Try
