@@ -1,6 +1,6 @@
 Public Class frmDataBase
     ''' <summary>
-    ''' Set only after a successful open in TestSQLConnectionString; OK compares the trimmed box
+    ''' Set to the saved value at load and after a successful open in TestSQLConnectionString; OK compares the trimmed box
     ''' text against it to decide whether to warn.
     ''' </summary>
     Private mTestedSQLConnectionString As String = ""
@@ -11,6 +11,7 @@ Public Class frmDataBase
     Private Sub frmDataBase_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         My.Settings.Load()
         txtSQLConnectionString.Text = My.Settings.HostDBConnectionString
+        mTestedSQLConnectionString = txtSQLConnectionString.Text.Trim
     End Sub
 
     Private Sub mnuOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOK.Click
