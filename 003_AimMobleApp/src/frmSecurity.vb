@@ -16,7 +16,7 @@ Public Class frmSecurity
     Private Sub btnChange_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnChange.Click
         Try
             'validation - As entered
-            If txtNewPass.Text <> String.Empty And txtNewPass.Text <> "" Then
+            If txtNewPass.Text.Trim <> String.Empty Then
                 mNewPass = txtNewPass.Text.Trim
             Else
                 MsgBox("Enter a value for the new password.", MsgBoxStyle.ApplicationModal + MsgBoxStyle.Exclamation, "Security Error")
