@@ -334,7 +334,7 @@ Public Class MotoFilterCapabilities : Inherits MotoCustomParameter
 		CanFilterTagsBasedOnRSSI = Misc.TestBit(tmp, 7)
 		CanFilterTagsBasedOnTimeOfTheDay = Misc.TestBit(tmp, 6)
 		CanFilterTagsBasedOnTheUTCTimestampOfTheTagRead = Misc.TestBit(tmp, 5)
-		Reserved = CByte(tmp >> 4) And &H7
+		Reserved = CByte(tmp >> 4) And &H1
 	End Sub 'ParseCustomDataFrom
 
 
@@ -345,7 +345,7 @@ Public Class MotoFilterCapabilities : Inherits MotoCustomParameter
 		Misc.SetBit(tmp, 7, CanFilterTagsBasedOnRSSI)
 		Misc.SetBit(tmp, 6, CanFilterTagsBasedOnTimeOfTheDay)
 		Misc.SetBit(tmp, 5, CanFilterTagsBasedOnTheUTCTimestampOfTheTagRead)
-		tmp = tmp Or CByte((Reserved And &H7) << 4)
+		tmp = tmp Or CByte((Reserved And &H1) << 4)
 
 		bw.Write(tmp)
 	End Sub 'EncodeCustomDataInto
@@ -423,7 +423,7 @@ Public Class MotoPersistenceCapabilities : Inherits MotoCustomParameter
 		CanSaveReaderConfiguration = Misc.TestBit(tmp, 7)
 		CanSaveReadTags = Misc.TestBit(tmp, 6)
 		CanSaveEventsAssociatedWithTags = Misc.TestBit(tmp, 5)
-		Reserved = CByte(tmp >> 4) And &H7
+		Reserved = CByte(tmp >> 4) And &H1
 	End Sub 'ParseCustomDataFrom
 
 
@@ -434,7 +434,7 @@ Public Class MotoPersistenceCapabilities : Inherits MotoCustomParameter
 		Misc.SetBit(tmp, 7, CanSaveReaderConfiguration)
 		Misc.SetBit(tmp, 6, CanSaveReadTags)
 		Misc.SetBit(tmp, 5, CanSaveEventsAssociatedWithTags)
-		tmp = tmp Or CByte((Reserved And &H7) << 4)
+		tmp = tmp Or CByte((Reserved And &H1) << 4)
 
 		bw.Write(tmp)
 	End Sub 'EncodeCustomDataInto
