@@ -674,16 +674,21 @@ Public Class MOTO_GET_RADIO_UPDATE_STATUS_RESPONSE
         Me.LLRPStatus = New LLRPStatus
         Me.LLRPStatus.ParseFrom(br)
         ' A fresh instance replaces any earlier one before parsing into it, so no value from a
-        ' previous message survives.
-        Me.UpdateStatusInfo = New MotoRadioUpdateStatusInfo
-        Me.UpdateStatusInfo.ParseFrom(br)
+        ' previous message survives. The update info is optional and is parsed only when the
+        ' custom data holds bytes beyond the status parameter.
+        If CustomDataSize > SizeOf(Me.LLRPStatus) Then
+            Me.UpdateStatusInfo = New MotoRadioUpdateStatusInfo
+            Me.UpdateStatusInfo.ParseFrom(br)
+        Else
+            Me.UpdateStatusInfo = Nothing
+        End If
     End Sub
 
     Protected Overrides Sub EncodeCustomDataInto(ByVal bw As BinaryWriter)
-        ' Both fields start as Nothing and are dereferenced here, so LLRPStatus and
-        ' UpdateStatusInfo must both be assigned before encoding.
+        ' LLRPStatus is dereferenced here, so it must be assigned before encoding. The optional
+        ' UpdateStatusInfo is written only when it is set.
         Me.LLRPStatus.EncodeInto(bw)
-        Me.UpdateStatusInfo.EncodeInto(bw)
+        bw.Write(Me.UpdateStatusInfo)
     End Sub
 
     Protected Overrides Sub WriteCustomFieldsTo(ByVal xw As XmlWriter)
