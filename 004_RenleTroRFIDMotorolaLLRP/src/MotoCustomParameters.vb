@@ -803,8 +803,8 @@ Public Class MotoFindItem
     End Property
 
     Protected Overrides Sub ParseCustomDataFrom(ByVal br As BinaryReader, ByVal CustomDataSize As UInt16)
-        Mode = CType(br.ReadByte, UInt16)
-        ModeParam = CType(br.ReadByte, UInt16)
+        Mode = br.ReadUInt16()
+        ModeParam = br.ReadUInt16()
         AntennaIds = br.ReadListOfUInt16()
     End Sub
 
