@@ -1,3 +1,5 @@
+Imports RenleTro.Logger
+
 Namespace Communications
 Public MustInherit Class ByteStreamIO
     Implements IDisposable
@@ -84,8 +86,15 @@ Public MustInherit Class ByteStreamIO
             ' lines.
             ReDim Preserve Parts(Parts.Length - 2)
 
+            ' A failing subscriber must not stop the remaining lines from being raised. Its
+            ' failure is logged, not passed on: the receive loops that call this stop receiving
+            ' when an exception reaches them.
             For Each Part As String In Parts
-                OnLineRx(Part)
+                Try
+                    OnLineRx(Part)
+                Catch PartEx As Exception
+                    AppLogger.LogMsg(LogLevel.DebugMsg, "Error receiving line: {0}", PartEx.Message)
+                End Try
             Next
 
         Catch ex As Exception
