@@ -80,16 +80,21 @@ Namespace Communications
 
       If tryIP Is Nothing Then
         'No valid IP; assume Host is a name
-        Dim EntryList As IPAddress() = Dns.GetHostEntry(Host).AddressList
-        ' Only the first resolved address is tried. A failed lookup throws from GetHostEntry
-        ' rather than returning False.
+        Dim EntryList As IPAddress() = Nothing
+        Try
+          EntryList = Dns.GetHostEntry(Host).AddressList
+        Catch ex As Exception
+        End Try
+        ' Only the first resolved address is tried. A failed lookup leaves tryIP as Nothing,
+        ' so False is returned.
         If (EntryList IsNot Nothing) AndAlso (EntryList.Length > 0) Then
           tryIP = EntryList(0)
         End If
       End If
 
       If tryIP Is Nothing Then
-        ' On this path NewSocket is left open.
+        ' On this path NewSocket is closed.
+        NewSocket.Close()
         Return False
       Else
         'Connect to the IP address with the given port
