@@ -136,7 +136,7 @@ Namespace Data
               Dim dat As Object = DataRdr(p.SourceColumn)
 
               'Replace out-of-range dates with nulls
-              If p.DbType = DbType.DateTime Then
+              If TypeOf dat Is DateTime Then
                 If Not Convert.IsDBNull(dat) Then
                   Dim d As DateTime = Convert.ToDateTime(dat)
                   ' Dates before 1901 are stored as NULL. For example, 1900-01-01 is inserted as
