@@ -91,11 +91,12 @@ Namespace Data
                         Tries += 1
 
                         ' -- Create the command object
-                        Dim SqlCmd As SqlCeCommand = mSqlConnection.CreateCommand
-                        SqlCmd.CommandText = CmdText
+                        Using SqlCmd As SqlCeCommand = mSqlConnection.CreateCommand
+                            SqlCmd.CommandText = CmdText
 
-                        ' -- Execute the non-query
-                        Ret = SqlCmd.ExecuteNonQuery()
+                            ' -- Execute the non-query
+                            Ret = SqlCmd.ExecuteNonQuery()
+                        End Using
                     Catch ex As SqlCeException
                         ' Any other error, or a busy error on the fifth try, is logged and ends
                         ' the loop.
@@ -163,26 +164,27 @@ Namespace Data
             SyncLock mLockObject
                 Try
                     ' -- Create the command object
-                    Dim SqlCmd As SqlCeCommand = mSqlConnection.CreateCommand
-                    SqlCmd.CommandText = CmdText
+                    Using SqlCmd As SqlCeCommand = mSqlConnection.CreateCommand
+                        SqlCmd.CommandText = CmdText
 
-                    ' -- Execute query and read results
-                    Dim Reader As SqlCeDataReader = SqlCmd.ExecuteReader()
-                    Try
-                        If (Reader.Read() = True) Then
-                            Try
-                                ObjVal = Reader(0)
-                            Catch ex As Exception
-                                ObjVal = Nothing
-                                LogException(ex, CmdText)
-                            End Try
-                        End If
-                    Catch ex As Exception
-                        LogException(ex, CmdText)
-                    Finally
-                        ' Closes the reader even when reading fails, before the lock is released.
-                        Reader.Close()
-                    End Try
+                        ' -- Execute query and read results
+                        Dim Reader As SqlCeDataReader = SqlCmd.ExecuteReader()
+                        Try
+                            If (Reader.Read() = True) Then
+                                Try
+                                    ObjVal = Reader(0)
+                                Catch ex As Exception
+                                    ObjVal = Nothing
+                                    LogException(ex, CmdText)
+                                End Try
+                            End If
+                        Catch ex As Exception
+                            LogException(ex, CmdText)
+                        Finally
+                            ' Closes the reader even when reading fails, before the lock is released.
+                            Reader.Close()
+                        End Try
+                    End Using
                 Catch ex As Exception
                     LogException(ex, CmdText)
                 End Try
@@ -380,7 +382,7 @@ Namespace Data
         End Function
 
         Public Shared Function AsValueString(ByVal DblVal As Double) As String
-            Return DblVal.ToString
+            Return DblVal.ToString(System.Globalization.CultureInfo.InvariantCulture)
         End Function
 
         Public Shared Function AsValueString(ByVal LongVal As Long) As String
