@@ -28,7 +28,7 @@ Namespace Data
         ''' <summary>
         ''' The backslashes make the colons and the dot literal characters.
         ''' </summary>
-        Public Const FULL_TIMESPAN_FORMAT As String = "HH\:mm\:ss\.fffffff"
+        Public Const FULL_TIMESPAN_FORMAT As String = "hh\:mm\:ss\.fffffff"
 
 #End Region
 
@@ -109,6 +109,7 @@ Namespace Data
                         Cmd.CommandText = CmdText
                         RowsAffected = Cmd.ExecuteNonQuery()
                     Catch ex As SqlException
+                        LogException(ex, CmdText)
                     Catch ex As Exception
                         LogException(ex, CmdText)
                     End Try
@@ -142,6 +143,7 @@ Namespace Data
                         SqlCmd.CommandText = CmdText
                         RowsAffected = SqlCmd.ExecuteNonQuery()
                     Catch ex As SqlException
+                        LogException(ex, CmdText)
                     Catch ex As Exception
                         LogException(ex, CmdText)
                     End Try
@@ -390,7 +392,7 @@ Namespace Data
         End Function
 
         Public Shared Function AsValueString(ByVal DblVal As Double) As String
-            Return (DblVal.ToString())
+            Return (DblVal.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Function
 
         Public Shared Function AsValueString(ByVal LongVal As Long) As String
