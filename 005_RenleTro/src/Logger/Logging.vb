@@ -24,8 +24,7 @@ Public Class FileLogger
 
         MyBase.New(LogLevel)
 
-        ' Errors are swallowed, so a directory that cannot be resolved or created leaves the
-        ' previous value in place.
+        ' A directory that cannot be resolved or created raises an exception here.
         SetLogFileDirectory(LogFileDir)
         mLogFileNamePrefix = LogFileNamePrefix
 
@@ -56,19 +55,15 @@ Public Class FileLogger
     End Property
 
     Public Sub SetLogFileDirectory(ByVal Dir As String)
-        Try
-            ' A relative path is resolved against the current working directory at the time of
-            ' this call.
-            Dir = System.IO.Path.GetFullPath(Dir)
+        ' A relative path is resolved against the current working directory at the time of
+        ' this call.
+        Dir = System.IO.Path.GetFullPath(Dir)
 
-            If Not System.IO.Directory.Exists(Dir) Then
-                Dim di As IO.DirectoryInfo = System.IO.Directory.CreateDirectory(Dir)
-            End If
+        If Not System.IO.Directory.Exists(Dir) Then
+            Dim di As IO.DirectoryInfo = System.IO.Directory.CreateDirectory(Dir)
+        End If
 
-            mLogFileDir = Dir
-        Catch ex As Exception
-
-        End Try
+        mLogFileDir = Dir
     End Sub
 
     ' Logger Function Implementations.
