@@ -107,8 +107,9 @@ Public MustInherit Class ThreadManager
     End Sub
 
     Private Sub Shutdown_Internal()
-        If (mShutdownEvent Is Nothing = False) Then
-            Dim bResult As Boolean = mShutdownEvent.Set
+        Dim shutdownEvt As System.Threading.ManualResetEvent = mShutdownEvent
+        If (shutdownEvt Is Nothing = False) Then
+            Dim bResult As Boolean = shutdownEvt.Set
 
             ' Runs on the caller's thread after the event is set, for waking a blocked ThreadMain.
             OnShutdownEventSet()
