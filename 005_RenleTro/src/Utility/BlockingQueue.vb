@@ -86,15 +86,20 @@ Public Class BlockingQueue(Of T)
     Public Sub Enqueue(ByVal Item As T, ByVal millisecondsTimeout As Integer)
         ' Enqueue, waiting until there is room in the buffer.
 
-        While mCount = mSize
+        Do
+            SyncLock mSyncRoot
+                If mCount < mSize Then
+                    ' The queue has space. Put the object in the buffer.
+                    PutObject(Item)
+                    Return
+                End If
+            End SyncLock
+
             ' The queue is full. Wait for space to become available.
             If Not WaitOnManualResetEvent(mWaitEnqueue, millisecondsTimeout) Then
                 Throw New TimeoutException
             End If
-        End While
-
-        ' The queue has space. Put the object in the buffer.
-        PutObject(Item)
+        Loop
     End Sub
 
     ''' <summary>
@@ -105,12 +110,14 @@ Public Class BlockingQueue(Of T)
         ' object and return true. Otherwise, return false to indicate the
         ' operation failed.
 
-        If mCount < mSize Then
-            PutObject(Item)
-            Return True
-        Else
-            Return False
-        End If
+        SyncLock mSyncRoot
+            If mCount < mSize Then
+                PutObject(Item)
+                Return True
+            Else
+                Return False
+            End If
+        End SyncLock
     End Function
 
     ''' <summary>
@@ -121,17 +128,21 @@ Public Class BlockingQueue(Of T)
         ' room in the queue or the timeout expires. Return true if the object
         ' was enqueued, false if the operation timed out.
 
-        While mCount >= mSize
+        Do
+            SyncLock mSyncRoot
+                If mCount < mSize Then
+                    PutObject(Item)
+
+                    Return True
+                End If
+            End SyncLock
+
             ' The queue is full. Wait for space to become available.
 
             If Not WaitOnManualResetEvent(mWaitEnqueue, millisecondsTimeout) Then
                 Return False
             End If
-        End While
-
-        PutObject(Item)
-
-        Return True
+        Loop
     End Function
 
     Public Function Dequeue() As T
@@ -144,15 +155,19 @@ Public Class BlockingQueue(Of T)
     Public Function Dequeue(ByVal millisecondsTimeout As Integer) As T
         ' Dequeue, waiting until there is an item in the buffer.
 
-        While mCount = 0
+        Do
+            SyncLock mSyncRoot
+                If mCount > 0 Then
+                    ' Get the object from the buffer.
+                    Return GetObject()
+                End If
+            End SyncLock
+
             ' Wait for an item to appear in the queue.
             If Not WaitOnManualResetEvent(mWaitDequeue, millisecondsTimeout) Then
                 Throw New TimeoutException
             End If
-        End While
-
-        ' Get the object from the buffer.
-        Return GetObject()
+        Loop
     End Function
 
     ''' <summary>
@@ -163,15 +178,17 @@ Public Class BlockingQueue(Of T)
         ' object and return true. Otherwise, return false to indicate the
         ' operation failed.
 
-        If mCount > 0 Then
-            Item = GetObject()
+        SyncLock mSyncRoot
+            If mCount > 0 Then
+                Item = GetObject()
 
-            Return True
-        Else
-            Item = Nothing
+                Return True
+            Else
+                Item = Nothing
 
-            Return False
-        End If
+                Return False
+            End If
+        End SyncLock
     End Function
 
     Public Function TryDequeue(ByRef Item As T, ByVal millisecondsTimeout As Integer) As Boolean
@@ -179,19 +196,23 @@ Public Class BlockingQueue(Of T)
         ' an item in the queue or the timeout expires. Return true if the object
         ' was dequeued, false if the operation timed out.
 
-        While mCount = 0
+        Do
+            SyncLock mSyncRoot
+                If mCount > 0 Then
+                    ' Get the object from the buffer.
+                    Item = GetObject()
+
+                    Return True
+                End If
+            End SyncLock
+
             ' The queue is empty. Wait for something to arrive.
             If Not WaitOnManualResetEvent(mWaitDequeue, millisecondsTimeout) Then
                 Item = Nothing
 
                 Return False
             End If
-        End While
-
-        ' Get the object from the buffer.
-        Item = GetObject()
-
-        Return True
+        Loop
     End Function
 
     ''' <summary>
@@ -227,19 +248,21 @@ Public Class BlockingQueue(Of T)
     ''' emptied.
     ''' </summary>
     Public Sub Clear()
-        mCount = 0
-        mHead = 0
-        mTail = 0
+        SyncLock mSyncRoot
+            mCount = 0
+            mHead = 0
+            mTail = 0
 
-        ' The queue is now empty: allow enqueue, block dequeue.
-        mWaitEnqueue.Set()
-        mWaitDequeue.Reset()
+            ' The queue is now empty: allow enqueue, block dequeue.
+            mWaitEnqueue.Set()
+            mWaitDequeue.Reset()
 
-        ' Clearing not strictly necessary, but assists
-        ' with garbage collection.
-        For i As Integer = 0 To mBuffer.Length - 1
-            mBuffer(i) = Nothing
-        Next
+            ' Clearing not strictly necessary, but assists
+            ' with garbage collection.
+            For i As Integer = 0 To mBuffer.Length - 1
+                mBuffer(i) = Nothing
+            Next
+        End SyncLock
     End Sub
 
     Protected Sub PutObject(ByVal Item As T)
