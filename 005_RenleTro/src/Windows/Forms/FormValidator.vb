@@ -614,11 +614,10 @@ Public Class FormValidator
             'If .Text is purely empty, then use the value of AllowBlank
             If String.IsNullOrEmpty(Ctrl.Text) Then Return _allowBlank
             Dim CtrlString As String = Ctrl.Text
-            'Validate this string with a match for a valid unsigned value.
+            'Parse this string as a signed 64-bit value.
             Dim ThisNumber As Int64
-            ' The same REGEX_UINT32 check as UIntegerRule gates the CLng conversion.
-            If Not Regex.IsMatch(CtrlString, REGEX_UINT32) Then Return False
-            ThisNumber = CLng(CtrlString)
+            ' Long.TryParse accepts a leading sign and rejects text outside the Int64 range.
+            If Not Long.TryParse(CtrlString, ThisNumber) Then Return False
             'Check to see if it is between that max and min.
             If _minValue <= ThisNumber AndAlso ThisNumber <= _maxValue Then
                 Return True
@@ -631,8 +630,8 @@ Public Class FormValidator
         ''' <param name="Ctrl">The control that the user is typing into.</param>
         ''' <param name="e">The KeyPress event from the textbox.</param>
         Public Overrides Sub HandleKeyPress(ByVal Ctrl As Control, ByVal e As KeyPressEventArgs)
-            ' Digits and control keys only, so a minus sign cannot be typed into this field.
-            e.Handled = Not (Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar))
+            ' Digits, control keys and the minus sign only.
+            e.Handled = Not (Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar) OrElse e.KeyChar = "-"c)
         End Sub
     End Class
     ''' <summary>
