@@ -41,9 +41,10 @@ Imports RenleTro.GalaxyTRACK.AIM.MelleLio
 #Region " Defines"
 
     ''' <summary>
-    ''' The URI accepts filter values 0..3, while ValidateFilterValue allows values up to 7.
+    ''' The URI accepts filter values 0..2, the ones the tag data constructor accepts, while
+    ''' ValidateFilterValue allows values up to 7.
     ''' </summary>
-    Private Const RegexPattern_FilterValue As String = "[0-3]"
+    Private Const RegexPattern_FilterValue As String = "[0-2]"
     Private Const RegexPattern_ProcCode As String = "([0-9]|[1-5][0-9]|6[0-3])"
     Private Const RegexPattern_PaintCount As String = "([0-9]|[1-2][0-9]|3[0-1])"
     Private Const RegexPattern_PartNumber As String = "[\x20-\x7F]{1,9}"
@@ -1120,9 +1121,9 @@ Imports RenleTro.GalaxyTRACK.AIM.MelleLio
         A = (EncodedMfrDate >> 9)
         Year = 2000 + A
         DayOfYear = (EncodedMfrDate And &H1FF)
-        ' A 9-bit field can hold up to 511, so any day past the end of that year is rejected
-        ' here before the date is built.
-        If (DayOfYear > CInt(IIf(DateTime.IsLeapYear(Year), 366, 365))) Then
+        ' A 9-bit field can hold 0 and up to 511, so day zero and any day past the end of that
+        ' year are rejected here before the date is built.
+        If (DayOfYear < 1) OrElse (DayOfYear > CInt(IIf(DateTime.IsLeapYear(Year), 366, 365))) Then
             Dim ErrorMessage As String = "is Invalid: Invalid Day Of Year"
             Throw (New EPCFieldInvalidException(EncodingScheme, "Manufacture Date Encoding", EncodedMfrDate, ErrorMessage))
         End If

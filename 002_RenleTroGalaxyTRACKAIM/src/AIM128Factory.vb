@@ -30,7 +30,7 @@ Public Class AIM128Factory
 	Public Overrides Function IsValidTagEncoding(ByVal Uri As String) As Boolean
 		' This pattern differs from AIM-96 in two fields. The second field allows 0-63, and the
 		' fourth allows 1 to 9 characters from \x20-\x7F instead of digits only.
-		Return Regex.IsMatch( Uri, "^(?i)urn:mellelio:tag:aim-128:(?-i)[0-3]\.([0-9]|[1-5][0-9]|6[0-3])\.([0-9]|[1-2][0-9]|3[0-1])\.[\x20-\x7F]{1,9}\.([1-9]|[1-2][0-9]|3[0-1])\.([1-9]|[1-2][0-9]|3[0-1])\.(201[4-9]|202[0-9]|203[0-1])-(0?[1-9]|1[0-2])-(0?[1-9]|[1-2][0-9]|3[0-1])\.([1-9]|[1-9][0-9]|[1-9][0-9][0-9]|[1-9][0-9][0-9][0-9]|1[0-5][0-9][0-9][0-9]|16[0-2][0-9][0-9]|163[0-7][0-9]|1638[0-3])$" )
+		Return Regex.IsMatch( Uri, "^(?i)urn:mellelio:tag:aim-128:(?-i)[0-2]\.([0-9]|[1-5][0-9]|6[0-3])\.([0-9]|[1-2][0-9]|3[0-1])\.[\x20-\x7F]{1,9}\.([1-9]|[1-2][0-9]|3[0-1])\.([1-9]|[1-2][0-9]|3[0-1])\.(201[4-9]|202[0-9]|203[0-1])-(0?[1-9]|1[0-2])-(0?[1-9]|[1-2][0-9]|3[0-1])\.([1-9]|[1-9][0-9]|[1-9][0-9][0-9]|[1-9][0-9][0-9][0-9]|1[0-5][0-9][0-9][0-9]|16[0-2][0-9][0-9]|163[0-7][0-9]|1638[0-3])$" )
 	End Function
 
 	Public Overrides Function Create( ByVal Gen2PC As UInt16, _
