@@ -142,7 +142,7 @@ Public Class MotoC1G2LLRPCapabilities
         Me.CanSupportWritingUserMemoryIndicatorBit = TestBit(B, 5)
         Me.CanSupportNXPCustomCommands = TestBit(B, 4)
         Me.CanSupportFujitsuCustomCommands = TestBit(B, 3)
-        Me.Reserved = CType(((B >> 4) And &HF), Byte)
+        Me.Reserved = CType((B And &H7), Byte)
     End Sub
 
     Protected Overrides Sub EncodeCustomDataInto(ByVal bw As BinaryWriter)
@@ -155,7 +155,7 @@ Public Class MotoC1G2LLRPCapabilities
         SetBit(B, 5, Me.CanSupportWritingUserMemoryIndicatorBit)
         SetBit(B, 4, Me.CanSupportNXPCustomCommands)
         SetBit(B, 3, Me.CanSupportFujitsuCustomCommands)
-        B = B Or ((Me.Reserved And &HF) << 4)
+        B = B Or (Me.Reserved And &H7)
         bw.Write(B)
     End Sub
 
@@ -469,7 +469,7 @@ Public Class MotoC1G2BlockPermalock
         ' lower bits hold ReadLock and Reserved.
         Me.MemoryBank = CType((B >> 6) And &H3, C1G2MemoryBank)
         Me.ReadLock = TestBit(B, 5)
-        Me.Reserved = CType(((B >> 4) And &HF), Byte)
+        Me.Reserved = CType((B And &H1F), Byte)
         Me.BlockPointer = br.ReadUInt16()
         Me.ReadBlockRange = br.ReadUInt16()
         ' The number of Mask entries comes from the stream through ReadListOfUInt16. The
@@ -486,7 +486,7 @@ Public Class MotoC1G2BlockPermalock
         ' tighter than Or, so the cast value is shifted first and then merged into B.
         B = B Or CType(CType(Me.MemoryBank, Integer) And &H3, Byte) << 6
         SetBit(B, 5, Me.ReadLock)
-        B = B Or ((Me.Reserved And &HF) << 4)
+        B = B Or (Me.Reserved And &H1F)
         bw.Write(B)
         bw.Write(Me.BlockPointer)
         bw.Write(Me.ReadBlockRange)

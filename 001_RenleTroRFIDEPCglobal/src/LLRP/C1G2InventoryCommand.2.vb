@@ -226,7 +226,7 @@ Namespace LLRP
             ' tested through Misc.TestBit.
             MemoryBank = CType(CByte((m >> 6) And &H3), C1G2MemoryBank)
             Match = Misc.TestBit(m, 5)
-            Reserved = CType(CByte((m >> 4) And &H3), Byte)
+            Reserved = CType(CByte(m And &H1F), Byte)
             Pointer = br.ReadUInt16()
             TagMask = br.ReadBitVector()
             TagData = br.ReadBitVector()
@@ -238,7 +238,7 @@ Namespace LLRP
             ' ParseDataFrom reads them. Reordering either side breaks both directions.
             m = CByte(m Or CByte((CType(MemoryBank, Byte) And &H3) << 6))
             Misc.SetBit(m, 5, Match)
-            m = CByte(m Or CByte((Reserved And &H3) << 4))
+            m = CByte(m Or CByte(Reserved And &H1F))
             bw.Write(m)
             bw.Write(Pointer)
             bw.Write(TagMask)
