@@ -55,7 +55,7 @@ Public Class GET_READER_CAPABILITIES
     Public Overrides ReadOnly Property DataSize() As UInt32
         Get
             ' The 1 is the RequestedData byte. Sub parameters add their own encoded sizes.
-            Return CType(1 + Misc.SizeOf(Of Parameter)(Me.SubParameters), UInt16)
+            Return CType(1 + Misc.SizeOf(Of Parameter)(Me.SubParameters), UInt32)
         End Get
     End Property
 
