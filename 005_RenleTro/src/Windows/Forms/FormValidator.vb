@@ -672,10 +672,10 @@ Public Class FormValidator
             'If .Text is purely empty, then use the value of AllowBlank
             If String.IsNullOrEmpty(Ctrl.Text) Then Return _allowBlank
             Dim CtrlString As String = Ctrl.Text
-            'Validate this string with a match for a valid unsigned value.
+            'Parse this string as an unsigned 64-bit value.
             Dim ThisNumber As UInt64
-            If Not Regex.IsMatch(CtrlString, REGEX_UINT32) Then Return False
-            ThisNumber = CULng(CtrlString)
+            ' ULong.TryParse rejects text outside the UInt64 range.
+            If Not ULong.TryParse(CtrlString, ThisNumber) Then Return False
             'Check to see if it is between that max and min.
             If _minValue <= ThisNumber AndAlso ThisNumber <= _maxValue Then
                 Return True
