@@ -126,6 +126,12 @@ Public Class BaseLibraryTests
         Dim UInt As New TextBox(), Ip As New TextBox()
         Validator.AddUInteger(UInt, "0", 0UI, UInteger.MaxValue)
         Validator.AddIPAddress(Ip, "127.0.0.1")
+        Dim Signed As New TextBox(), Unsigned As New TextBox()
+        Validator.AddLong(Signed, -5L, -10L, 10L)
+        Validator.AddULong(Unsigned, 0UL, 0UL, ULong.MaxValue)
+        Assert.True(Validator.IsControlValid(Signed))
+        Unsigned.Text = "18446744073709551615"
+        Assert.True(Validator.IsControlValid(Unsigned))
         Dim Cases As New Dictionary(Of String, Boolean) From {
             {"4294967295", True}, {"0004294967295", True}, {"4294967296", False}, {"99999999999", False}, {"-1", False}, {"12a", False}}
         For Each C In Cases
@@ -244,7 +250,8 @@ Public Class BaseLibraryTests
         Next
         Source.Open()
         Dim Fill = Source.CreateCommand()
-        Fill.CommandText = "INSERT INTO Part VALUES ('A1', 2, '2020-01-02 03:04:05'); INSERT INTO Part VALUES ('B''2', NULL, '1900-01-01 00:00:00')"
+        ' The old date comes first, before any row has set the parameter's type.
+        Fill.CommandText = "INSERT INTO Part VALUES ('B''2', NULL, '1900-01-01 00:00:00'); INSERT INTO Part VALUES ('A1', 2, '2020-01-02 03:04:05')"
         Fill.ExecuteNonQuery()
         Assert.True(CopyTable(Source, Destination, "Part"))
         Assert.Equal(ConnectionState.Closed, Source.State)

@@ -21,6 +21,11 @@ Public Class GalaxyTRACKAIMTests
         Assert.Equal(123UI, Back96.PartNumber)
         Assert.Equal(0, Back96.CompareTo(Old))
         Assert.Equal(Old.GetTagUriString(), AIM96.ParseTagEncodingURI(Old.GetTagUriString()).GetTagUriString())
+        ' Manufacture date bits 27-14 holding 2016 with day zero are no date.
+        Dim Words As UShort() = Old.GetEPCData()
+        Words(4) = CUShort((Words(4) And &HF000) Or ((16 << 9) >> 2))
+        Words(5) = CUShort(Words(5) And &H3FFF)
+        Assert.Null(AIM96.TryConvertTagDataToAIM96(Old.ProtocolControl, Words))
 
         ' As the main screen converts a molded part's AIM-96 tag before writing it.
         Dim Converted As New AIM128(AIM128.FilterValues.Other, CByte(Back96.ProcCode), Back96.PaintCount, Back96.PartNumber.ToString, Back96.PlantCode, Back96.StationId, Back96.MfrDate, Back96.SerialNumber)

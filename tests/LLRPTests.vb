@@ -152,6 +152,22 @@ Public Class LLRPTests
     End Sub
 
     <Fact>
+    Public Sub FlagsClearedAfterParsingGoOutCleared()
+        ' A parsed flag must not come back through Reserved once it is cleared; byte 10 follows
+        ' the message header and byte 4 the parameter header.
+        Dim Config As SET_READER_CONFIG = DirectCast(MessageFactory.Parse(New SET_READER_CONFIG(1, True).Encode()), SET_READER_CONFIG)
+        Config.ResetToFactoryDefault = False
+        Assert.Equal(CByte(0), Config.Encode()(10))
+        Dim Target As New C1G2TargetTag(C1G2MemoryBank.EPC, True, 16, 16, New Byte() {&HFF, &HFF}, 16, New Byte() {&H30, 0})
+        Target = DirectCast(ParameterFactory.ParseOne(New BinaryReader(Target.Encode())), C1G2TargetTag)
+        Target.Match = False
+        Assert.Equal(CByte(&H40), Target.Encode()(4))
+        Dim Selector As C1G2EPCMemorySelector = DirectCast(ParameterFactory.ParseOne(New BinaryReader(New C1G2EPCMemorySelector(True, True).Encode())), C1G2EPCMemorySelector)
+        Selector.EnableCRC = False
+        Assert.Equal(CByte(&H40), Selector.Encode()(4))
+    End Sub
+
+    <Fact>
     Public Sub UnknownCustomParametersAndTruncatedMessagesAreHandled()
         Dim Custom As New UnknownCustomParameter() With {.EncodedVendorIdentifier = 99, .EncodedParameterSubtype = 5, .Payload = New Byte() {1, 2, 3}}
         Dim Back As Parameter = ParameterFactory.ParseOne(New BinaryReader(Custom.Encode()))
