@@ -1113,13 +1113,13 @@ Imports RenleTro.GalaxyTRACK.AIM.MelleLio
 
         Dim Result As DateTime
 
-        Dim A, Year, DayOfYear As Integer
+        Dim YearOffset, Year, DayOfYear As Integer
 
 
         ' This undoes EncodeMfrDate: shifting right by 9 recovers the 5-bit year offset, and
         ' masking with &H1FF recovers the 9-bit day of year.
-        A = (EncodedMfrDate >> 9)
-        Year = 2000 + A
+        YearOffset = (EncodedMfrDate >> 9)
+        Year = 2000 + YearOffset
         DayOfYear = (EncodedMfrDate And &H1FF)
         ' A 9-bit field can hold 0 and up to 511, so day zero and any day past the end of that
         ' year are rejected here before the date is built.
@@ -1130,8 +1130,8 @@ Imports RenleTro.GalaxyTRACK.AIM.MelleLio
 
         ' Convert Year/DayOfYear into a date.
 
-        Dim Int As DateTime = New DateTime(Year, 1, 1)
-        Result = Int.AddDays(DayOfYear - 1)
+        Dim FirstOfYear As DateTime = New DateTime(Year, 1, 1)
+        Result = FirstOfYear.AddDays(DayOfYear - 1)
         ' Decoded dates before MinMfrDate or after MaxMfrDate are rejected, so IsValid and the
         ' MfrDate getter only accept 2014 through 2031.
         If (Result.CompareTo(MinMfrDate) < 0) OrElse (Result.CompareTo(MaxMfrDate) > 0) Then

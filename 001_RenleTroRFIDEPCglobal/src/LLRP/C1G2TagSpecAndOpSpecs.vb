@@ -226,7 +226,7 @@ Namespace LLRP
             ' tested through Misc.TestBit.
             MemoryBank = CType(CByte((m >> 6) And &H3), C1G2MemoryBank)
             Match = Misc.TestBit(m, 5)
-            Reserved = CType(CByte(m And &H1F), Byte)
+            Reserved = CByte(m And &H1F)
             Pointer = br.ReadUInt16()
             TagMask = br.ReadBitVector()
             TagData = br.ReadBitVector()
@@ -349,7 +349,7 @@ Namespace LLRP
             ' Only two bits of this byte carry the memory bank, so enum values above 3 cannot
             ' round-trip.
             MemoryBank = CType(CByte((m >> 6) And &H3), C1G2MemoryBank)
-            Reserved = CType(CByte((m >> 4) And &H3), Byte)
+            Reserved = CByte((m >> 4) And &H3)
             Me.WordPointer = br.ReadUInt16()
             Me.WordCount = br.ReadUInt16()
         End Sub
@@ -451,7 +451,7 @@ Namespace LLRP
             ' The byte layout is the same as in C1G2Read: memory bank in the top two bits and
             ' Reserved below it.
             MemoryBank = CType(CByte((m >> 6) And &H3), C1G2MemoryBank)
-            Reserved = CType(CByte((m >> 4) And &H3), Byte)
+            Reserved = CByte((m >> 4) And &H3)
             Me.WordPointer = br.ReadUInt16()
             Me.WriteData = br.ReadListOfUInt16()
         End Sub
@@ -770,7 +770,7 @@ Namespace LLRP
             ' The byte layout is the same as in C1G2Read: memory bank in the top two bits and
             ' Reserved below it.
             MemoryBank = CType(CByte((m >> 6) And &H3), C1G2MemoryBank)
-            Reserved = CType(CByte((m >> 4) And &H3), Byte)
+            Reserved = CByte((m >> 4) And &H3)
             Me.WordPointer = br.ReadUInt16()
             Me.WordCount = br.ReadUInt16()
         End Sub
