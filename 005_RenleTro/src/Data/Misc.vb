@@ -137,13 +137,11 @@ Namespace Data
 
               'Replace out-of-range dates with nulls
               If TypeOf dat Is DateTime Then
-                If Not Convert.IsDBNull(dat) Then
-                  Dim d As DateTime = Convert.ToDateTime(dat)
-                  ' Dates before 1901 are stored as NULL. For example, 1900-01-01 is inserted as
-                  ' NULL.
-                  If (d.Year < 1901) Then
-                    dat = DBNull.Value
-                  End If
+                Dim d As DateTime = Convert.ToDateTime(dat)
+                ' Dates before 1901 are stored as NULL. For example, 1900-01-01 is inserted as
+                ' NULL.
+                If (d.Year < 1901) Then
+                  dat = DBNull.Value
                 End If
               End If
 
