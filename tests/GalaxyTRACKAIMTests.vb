@@ -66,12 +66,21 @@ Public Class GalaxyTRACKAIMTests
             End Sub)
     End Function
 
+    ''' <summary>The last port FreePort handed out; below the ephemeral range, so no outgoing connection takes it meanwhile.</summary>
+    Private Shared LastPort As Integer = 20000 + Process.GetCurrentProcess().Id Mod 10000
+
+    ''' <summary>A loopback port that is free now and that no later call hands out again.</summary>
     Friend Shared Function FreePort() As Integer
-        Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        Probe.Start()
-        Dim Port As Integer = CType(Probe.LocalEndpoint, IPEndPoint).Port
-        Probe.Stop()
-        Return Port
+        Do
+            LastPort += 1
+            Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, LastPort)
+            Try
+                Probe.Start()
+                Probe.Stop()
+                Return LastPort
+            Catch ex As Sockets.SocketException
+            End Try
+        Loop
     End Function
 
     <Fact>
