@@ -173,6 +173,10 @@ Public Class LLRPTests
         Dim Back As Parameter = ParameterFactory.ParseOne(New BinaryReader(Custom.Encode()))
         Assert.IsType(Of UnknownCustomParameter)(Back)
         Assert.Equal(Custom.Encode(), Back.Encode())
+        Dim Tlv As Byte() = {&H3, &HE7, 0, 6, 1, 2}
+        Dim UnknownTlv As Parameter = ParameterFactory.ParseOne(New BinaryReader(Tlv))
+        Assert.Equal(999US, UnknownTlv.Type)
+        Assert.Equal(Tlv, UnknownTlv.Encode())
         Dim Bytes As Byte() = New START_ROSPEC(3, 1).Encode()
         Assert.ThrowsAny(Of Exception)(Function() MessageFactory.Parse(Bytes.Take(Bytes.Length - 1).ToArray()))
     End Sub
@@ -192,6 +196,8 @@ Public Class LLRPTests
                     Send(Stream, Hello)
                     Dim Request As Message = ReadMessage(Stream)
                     Seen.Add(Request)
+                    ' A response to an earlier command that gave up waiting comes first.
+                    Send(Stream, New GET_SUPPORTED_VERSION_RESPONSE(Request.MessageID + 100UI) With {.CurrentVersion = 1, .SupportedVersion = 2, .LLRPStatus = Ok()})
                     Send(Stream, New GET_SUPPORTED_VERSION_RESPONSE(Request.MessageID) With {.CurrentVersion = 1, .SupportedVersion = 1, .LLRPStatus = Ok()})
                     Send(Stream, New KEEPALIVE(77))
                     Seen.Add(ReadMessage(Stream))

@@ -504,11 +504,15 @@ Public Class LLRPComm
         RspFrame = Nothing
         Try
             If SendMessageNoProcessingNoReply(CmdFrame) Then
-                ' Each command waits up to CommandResponseTimeout, which is 4000 ms.
+                ' Each wait for a frame lasts up to CommandResponseTimeout, which is 4000 ms.
                 RxRsp(RspFrame, CommandResponseTimeout)
+                ' The response must carry the ID that SendMessage stamped on the command. A
+                ' dequeued frame with any other ID, a late response to a command that gave up, is
+                ' dropped and the wait goes on.
+                Do While RspFrame IsNot Nothing AndAlso RspFrame.MessageID <> CmdFrame.MessageID
+                    RxRsp(RspFrame, CommandResponseTimeout)
+                Loop
                 If RspFrame IsNot Nothing Then
-                    ' The response must carry the ID that SendMessage stamped on the command. A
-                    ' dequeued frame with any other ID is dropped and the call returns False.
                     If RspFrame.MessageID = CmdFrame.MessageID Then
                         Return True
                     End If
@@ -570,8 +574,7 @@ Public Class LLRPComm
     Private Sub OnMsgReceived(msg As Message)
         ' Responses are queued for the thread waiting in InternalSendMessage, and notifications
         ' are handled right away on the receiving call. A response that arrives after its sender
-        ' gave up stays queued and is taken by the next command's wait, where the ID check makes
-        ' that command fail.
+        ' gave up stays queued until the next command's wait drops it.
         If Not msg.IsNotification Then
             mRxQueue.Enqueue(msg)
         Else

@@ -1111,6 +1111,8 @@ Partial Public Class UnknownTLVParameter
   ''' <remarks>This constructor is protected so that it is only used internally by the library
   ''' or through reflection.</remarks>
   Protected Friend Sub New(ByVal br As BinaryReader)
+    ' The type is taken from the header first, because parsing checks it against Type.
+    EncodedType = PeekParameterType(br)
     ParseFrom(br)
   End Sub
 #End Region

@@ -77,9 +77,7 @@ Namespace LLRP
             End If
             If TVParameter.IsTVParameter(br) Then Throw New Exception(String.Format("Unknown TV parameter type {0}: its length can't be known", Code))
 
-            Dim Unknown As Parameter = CType(Activator.CreateInstance(GetType(UnknownTLVParameter), BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, New Object() {Code}, Nothing), Parameter)
-            Unknown.ParseFrom(br)
-            Return Unknown
+            Return CType(Activator.CreateInstance(GetType(UnknownTLVParameter), BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, New Object() {br}, Nothing), Parameter)
         End Function
     End Class
 End Namespace
