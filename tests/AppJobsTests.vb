@@ -16,6 +16,19 @@ Public Class AppJobsTests
         Public ReadOnly Main As frmMain
 
         Public Sub New(ByVal ParamArray Tags As String())
+            Me.New(Nothing, Tags)
+        End Sub
+
+        ''' <summary>With HostSql run on the host's database before the program starts.</summary>
+        Public Sub New(ByVal HostSql As String, ByVal Tags As String())
+            If HostSql IsNot Nothing Then
+                Using Db As New System.Data.SqlServerCe.SqlCeConnection("Data Source=" & Host.DbFile)
+                    Db.Open()
+                    Dim Cmd As System.Data.SqlServerCe.SqlCeCommand = Db.CreateCommand()
+                    Cmd.CommandText = HostSql
+                    Cmd.ExecuteNonQuery()
+                End Using
+            End If
             Field = New ReaderTests.TestReader(Tags)
             Host.PlaceSettings()
             Console.SetIn(Scanner)
@@ -77,7 +90,7 @@ Public Class AppJobsTests
 
     <Fact>
     Public Sub TagInTheFieldIsCheckedAgainstTheRoutedPart()
-        Using S As New Station(ReaderTests.SGTINLine)
+        Using S As New Station("INSERT INTO PartDetail VALUES ('4711', '4711200RED', 'Front bumper, red, longer number', 2, 12, 1, '2024-01-15 08:00:00', NULL)", {ReaderTests.SGTINLine})
             S.ScanRoutedPart("4711200")
             Assert.True(S.WaitForBox("This Tag is not configured as an AIM tag."))
             File.WriteAllLines(S.Field.TagFile, {AIM128Of4711, AIM96Of5820})
@@ -89,6 +102,13 @@ Public Class AppJobsTests
             Assert.Equal("4711", S.Label("txtMoldedPartNbr"))
             Assert.True(FormDriver.Find(Of Button)(S.Main, "btnWriteTag").Enabled)
             Assert.True(FormDriver.PumpUntil(Function() S.Host.LogText().Contains("Type=ReadUntaggedDataTag Tag=" & AIM128Of4711.Split(" "c)(0))))
+            ' A routed part number longer than the tag holds is reported, and Look for Tags reads again.
+            FormDriver.Find(Of Button)(S.Main, "btnReset").PerformClick()
+            S.ScanRoutedPart("4711200RED")
+            Dim Boxes As Integer = S.Driver.Messages.Count
+            Assert.True(FormDriver.PumpUntil(Function() S.Driver.Messages.Count > Boxes, 15000))
+            FormDriver.Find(Of Button)(S.Main, "btnStartRFID").PerformClick()
+            Assert.True(FormDriver.PumpUntil(Function() S.Driver.Messages.Count > Boxes + 1, 15000))
         End Using
     End Sub
 
@@ -123,6 +143,16 @@ Public Class AppJobsTests
             S.Driver.Answer = DialogResult.No
             FormDriver.Find(Of Button)(S.Main, "btnStartRFID").PerformClick()
             Assert.True(S.WaitForBox("The last Tag was not verified. Do you want to Verify the last tag?"))
+            ' No looks for tags again. A read-back that finds no tag fails too, and looking reads again after it.
+            Assert.True(FormDriver.PumpUntil(Function() S.Message() = "Ready to Write Tag", 15000))
+            FormDriver.Find(Of Button)(S.Main, "btnWriteTag").PerformClick()
+            Assert.True(FormDriver.PumpUntil(Function() S.Message() = "Verifying Tag", 15000))
+            File.WriteAllLines(S.Field.TagFile, New String() {})
+            Assert.True(FormDriver.PumpUntil(Function() S.Message() = "Tag Verify Failed", 20000), S.Message())
+            FormDriver.Find(Of Button)(S.Main, "btnStartRFID").PerformClick()
+            Assert.True(FormDriver.PumpUntil(Function() S.Message() = "Looking for Tags", 15000))
+            File.WriteAllLines(S.Field.TagFile, {AIM128Of4711})
+            Assert.True(FormDriver.PumpUntil(Function() S.Message() = "Ready to Write Tag", 15000), S.Message())
         End Using
     End Sub
 End Class

@@ -493,8 +493,11 @@ Public Class frmMain
                                 RFID_ReadTags(True)
                             End If
                         Catch ex As Exception
-                            'Sometimes we read Tags twice due to external loop, on seconds call
-                            'We won't find any tags, so cast will fail. Catch it here....
+                            ' A tag that can't be handled, such as one that can't hold the routed
+                            ' part number, is reported. Reading stays off until the operator
+                            ' presses Look for Tags.
+                            LogMsgUncond(LogLevel.Error, "Error in {0}.{1}() = {2}", Me.Name, "mRdrMgr_RFIDReadPerformed", ex.ToString)
+                            MessageBox.Show(ex.Message, "Tag Read Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                         End Try
                     Next
 
@@ -534,6 +537,11 @@ Public Class frmMain
                 ' An empty read while looking asks for reading again. RFID_ReadTags starts a new
                 ' read only if its flag shows reading is off.
                 RFID_ReadTags(True)
+            ElseIf mRunMode = RunModes.VerifyingTag Then
+                ' The timed verification read ended with no tag, so reading is off and the
+                ' verification failed.
+                RFID_ReadTags(False)
+                SetState(RunModes.VerifyTagFailed)
             End If
 
         Catch ex As Exception
@@ -822,9 +830,10 @@ Public Class frmMain
         Else
             AIMTagToWrite = Nothing
             AimTagWritten = Nothing
-            ' Entering LookingForTags when already in that state does nothing, so the reader is
-            ' not restarted.
+            ' Entering LookingForTags when already in that state does nothing, so reading that
+            ' was stopped in that state is started here.
             SetState(RunModes.LookingForTags)
+            RFID_ReadTags(True)
         End If
     End Sub
 End Class
