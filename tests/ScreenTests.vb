@@ -131,7 +131,10 @@ Public Class ScreenTests
             Change.PerformClick()
             Assert.True(FormDriver.PumpUntil(Function() Not Screen.Visible))
             Assert.Equal("The password has been Changed!", Driver.Messages(3))
-            Assert.Contains("<InstalledResourceCode>abc</InstalledResourceCode>", File.ReadAllText("/Application/AimMobleApp/AimMobleApp.config"))
+            ' Only a salted hash of the new password is stored, as salt:hash in Base64.
+            Dim Stored As String() = Xml.Linq.XDocument.Load("/Application/AimMobleApp/AimMobleApp.config").Root.Element("InstalledResourceCode").Value.Split(":"c)
+            Dim Kdf As New Security.Cryptography.Rfc2898DeriveBytes("abc", Convert.FromBase64String(Stored(0)), 10000)
+            Assert.Equal(Stored(1), Convert.ToBase64String(Kdf.GetBytes(20)))
         End Using
     End Sub
 End Class

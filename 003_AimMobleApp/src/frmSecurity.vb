@@ -35,7 +35,9 @@ Public Class frmSecurity
                 Exit Try
             End If
 
-            My.Settings.InstalledResourceCode = mNewPass
+            ' Only a salted hash is stored: the random salt and the PBKDF2 hash, in Base64, as salt:hash.
+            Dim Kdf As New System.Security.Cryptography.Rfc2898DeriveBytes(mNewPass, 16, 10000)
+            My.Settings.InstalledResourceCode = Convert.ToBase64String(Kdf.Salt) & ":" & Convert.ToBase64String(Kdf.GetBytes(20))
             My.Settings.Save()
             txtConfirmPass.Text = String.Empty
             txtNewPass.Text = String.Empty
