@@ -85,6 +85,11 @@ Public Class BaseLibraryTests
         Assert.Equal(1, Sixteen.Test(4))
         Assert.Equal(0, Sixteen.Test(5))
         Assert.Throws(Of IndexOutOfRangeException)(Sub() Sixteen.Set(16))
+        Sixteen.LeftShift(24)
+        Assert.Equal("0000", Sixteen.GetHexString())
+        Sixteen.Set()
+        Sixteen.RightShift(24)
+        Assert.Equal("0000", Sixteen.GetHexString())
     End Sub
 
     <Fact>

@@ -21,7 +21,7 @@ Namespace Communications
 
         ' Class Data
         '-----------------------------------------------------------------------------------------------------------------------------------
-        Private miReceiveBytesThreshold As Integer = 0 ' Read data now
+        Private miReceiveBytesThreshold As Integer = 1 ' Read data now
         Private moSerialPort As SerialPort
         Private mstrComPort As String = Nothing
         Private miBaudRate As Integer = 0

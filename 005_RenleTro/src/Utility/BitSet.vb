@@ -112,7 +112,7 @@ Public Class BitSet
                     mBits(i) = mBits(i - cShifts)
                 Next
 
-                For i As Integer = cShifts - 1 To 0 Step -1
+                For i As Integer = Math.Min(cShifts, mBits.Length()) - 1 To 0 Step -1
                     mBits(i) = 0
                 Next
             End If
@@ -145,7 +145,7 @@ Public Class BitSet
                     mBits(i) = mBits(i + cShifts)
                 Next
 
-                For i As Integer = mBits.Length() - cShifts To mBits.Length() - 1
+                For i As Integer = Math.Max(mBits.Length() - cShifts, 0) To mBits.Length() - 1
                     mBits(i) = 0
                 Next
             End If
