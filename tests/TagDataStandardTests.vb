@@ -91,6 +91,15 @@ Public Class TagDataStandardTests
         Twenty.Set()
         Assert.Equal(20, Twenty.Count)
         Assert.True(EPCBitSet.ParseHex("10000").CompareTo(EPCBitSet.ParseHex("0FFFF")) > 0)
+        Assert.Equal(0, (Twenty >> 4).CompareTo(EPCBitSet.ParseHex("0FFFF")))
+        Dim Shrunk As EPCBitSet = EPCBitSet.ParseHex("FFFFFFFF")
+        Shrunk.Resize(20)
+        Assert.Equal(0, Shrunk.CompareTo(Twenty))
+        Twenty.LeftShift(48)
+        Assert.False(Twenty.Any)
+        Shrunk.RightShift(48)
+        Assert.False(Shrunk.Any)
+        Assert.NotNull(EPCEncodingFactory.TryConvertTagDataToEPCEncoding(&H800, Words("1234")))
     End Sub
 
     <Fact>

@@ -190,6 +190,8 @@ Public Class EPCBitSet
       mLastWordMask = CType(&HFFFF, UInt16)
     Else
       mLastWordMask = Not ((1US << (mShiftBits And 15)) - 1US)
+      ' Bits of a shrunk set that now lie in the padding are cleared.
+      mBitData(mBitData.Length - 1) = CType(mBitData(mBitData.Length - 1) And mLastWordMask, UInt16)
     End If
 
   End Sub
@@ -236,7 +238,7 @@ Public Class EPCBitSet
 
         Next
 
-        For lcl_iter_inner = mBitData.Length - 1 - lcl_ShiftWords + 1 To mBitData.Length - 1
+        For lcl_iter_inner = Math.Max(mBitData.Length - 1 - lcl_ShiftWords + 1, 0) To mBitData.Length - 1
           mBitData(lcl_iter_inner) = 0
 
         Next
@@ -288,7 +290,7 @@ Public Class EPCBitSet
 
         Next
 
-        For lcl_iter = lcl_ShiftWords - 1 To 0 Step -1
+        For lcl_iter = Math.Min(lcl_ShiftWords, mBitData.Length) - 1 To 0 Step -1
           mBitData(lcl_iter) = 0
 
         Next
@@ -312,6 +314,9 @@ Public Class EPCBitSet
         Next
 
       End If
+
+      ' Bits moved into the padding at the low end of the last word are cleared.
+      If mShiftBits > 0 Then mBitData(mBitData.Length - 1) = CType(mBitData(mBitData.Length - 1) And mLastWordMask, UInt16)
 
     ElseIf ShiftBits < 0 Then
 

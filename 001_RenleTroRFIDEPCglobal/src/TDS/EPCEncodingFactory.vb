@@ -125,7 +125,7 @@ Public Class EPCEncodingFactory
         Try
             ' Data given as words goes back through hex parsing, so it gets the same dispatch as a
             ' hex string. Any failure returns Nothing.
-            Dim hex As String = Gen2PC.ToString("X") + Functions.DefaultEPCDataSeparator + Utility.ArrayEx.AsString(Of UInt16)(EPCData, "X4", "")
+            Dim hex As String = Gen2PC.ToString("X4") + Functions.DefaultEPCDataSeparator + Utility.ArrayEx.AsString(Of UInt16)(EPCData, "X4", "")
 
             Dim aTag As EPCEncoding = Nothing
             Dim success As Boolean = EPCEncodingFactory.TryParseHex(hex, aTag)

@@ -370,9 +370,9 @@ Namespace TDS
         ''' <param name="SerialNumber">Serial Number to test</param>
         ''' <returns>True, if valid<para />False, if invalid</returns>
         Shared Function IsValidSerialNumber(ByVal SerialNumber As String) As Boolean
-            ' Accepts zero to 17 characters, so an empty serial is valid, and \s admits whitespace
-            ' inside it. A null argument makes Regex.IsMatch throw ArgumentNullException.
-            Return Regex.IsMatch(SerialNumber, "^[A-Za-z0-9/\s\-'.%()+,:;?!=*_]{0,17}$")
+            ' Accepts zero to 17 digits, so an empty serial is valid; the serial is encoded as a
+            ' number. A null argument makes Regex.IsMatch throw ArgumentNullException.
+            Return Regex.IsMatch(SerialNumber, "^[0-9]{0,17}$")
         End Function 'IsValidSerialNumber
 
         ''' <summary>Converts string serial number to numeric encoded form</summary>

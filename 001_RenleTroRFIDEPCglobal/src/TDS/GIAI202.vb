@@ -270,7 +270,7 @@ Namespace TDS
     ''' <param name="PartitionValue">Only values 0-6 allowed.</param>
     Public Overloads Shared Function GetIndividualAssetReferenceNumBits(ByVal PartitionValue As Integer) As Integer
         GIAI202.VerifyPartitionValueIsInRange(PartitionValue)
-        Return 38 - GIAI202.CompanyPrefixNumBitsTable(PartitionValue)
+        Return 188 - GIAI202.CompanyPrefixNumBitsTable(PartitionValue)
     End Function
 
     ''' <summary>
@@ -279,7 +279,7 @@ Namespace TDS
     ''' <param name="PartitionValue">Only values 0-6 allowed.</param>
     Public Overloads Shared Function GetIndividualAssetReferenceLength(ByVal PartitionValue As Integer) As Integer
         GIAI202.VerifyPartitionValueIsInRange(PartitionValue)
-        Return 13 - GIAI202.CompanyPrefixLengthTable(PartitionValue)
+        Return 30 - GIAI202.CompanyPrefixLengthTable(PartitionValue)
     End Function
 
     ''' <summary>

@@ -48,9 +48,9 @@ Namespace TDS
             Me.PartitionValue = PartitionValue
             Me.CompanyPrefix = CompanyPrefix
             Me.LocationReference = LocationReference
-            ' The extension is written through EncodeExtensionComponent, the same as any other
-            ' value given to the property.
-            Me.ExtensionComponent = String.Empty
+            ' An empty string fails IsValidExtensionComponent, which requires 1 to 13 characters,
+            ' so this constructor stores a one-character "0".
+            Me.ExtensionComponent = "0"
         End Sub
 
         ''' <summary>
