@@ -36,7 +36,9 @@ Public Class MotorolaLLRPTests
         Dim RSSIRange As New Moto.MotoFilterRSSIRange() With {.Reserved = 5}
         RSSIRange.SubParameters.Add(New Moto.MotoUTCTimestamp(3UL))
         Dim Permalock As New Moto.MotoC1G2BlockPermalockOpSpecResult() With {.OpSpecID = 4, .Status = New List(Of UShort) From {&HFF00}}
-        For Each Param As Parameter In {New Moto.MotoC1G2LLRPCapabilities(True, False, True, False, True) With {.Version = 2}, Permalock, TimeRange, RSSIRange, New Moto.MotoFindItem(2) With {.Mode = 1, .ModeParam = 3}}
+        Dim AccessPassword As UInteger = &H12345678UI
+        For Each Param As Parameter In {New Moto.MotoC1G2LLRPCapabilities(True, False, True, False, True) With {.Version = 2}, Permalock, TimeRange, RSSIRange, New Moto.MotoFindItem(2) With {.Mode = 1, .ModeParam = 3},
+                                          New Moto.MotoC1G2BlockPermalock(5, AccessPassword, C1G2MemoryBank.UserMemory, True, 0, 1, New List(Of UShort) From {&HFFFF})}
             Dim Bytes As Byte() = Param.Encode()
             Dim Reader As New BinaryReader(Bytes.Concat({CByte(&HAA)}).ToArray())
             Dim Back As Parameter = ParameterFactory.ParseOne(Reader)

@@ -414,7 +414,7 @@ Public Class MotoC1G2BlockPermalock
 
     Public Sub New( _
         ByVal OpSpecID As UShort, _
-        ByVal AccessPassword As UShort, _
+        ByVal AccessPassword As UInteger, _
         ByVal MemoryBank As C1G2MemoryBank, _
         ByVal ReadLock As Boolean, _
         ByVal BlockPointer As UShort, _
