@@ -513,9 +513,7 @@ Public Class LLRPComm
                     RxRsp(RspFrame, CommandResponseTimeout)
                 Loop
                 If RspFrame IsNot Nothing Then
-                    If RspFrame.MessageID = CmdFrame.MessageID Then
-                        Return True
-                    End If
+                    Return True
                 End If
             Else
                 'Command send failed because no connection with reader
