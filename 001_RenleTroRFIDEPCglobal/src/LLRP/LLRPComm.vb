@@ -505,13 +505,12 @@ Public Class LLRPComm
         Try
             If SendMessageNoProcessingNoReply(CmdFrame) Then
                 ' Each wait for a frame lasts up to CommandResponseTimeout, which is 4000 ms.
-                RxRsp(RspFrame, CommandResponseTimeout)
                 ' The response must carry the ID that SendMessage stamped on the command. A
                 ' dequeued frame with any other ID, a late response to a command that gave up, is
                 ' dropped and the wait goes on.
-                Do While RspFrame IsNot Nothing AndAlso RspFrame.MessageID <> CmdFrame.MessageID
+                Do
                     RxRsp(RspFrame, CommandResponseTimeout)
-                Loop
+                Loop While RspFrame IsNot Nothing AndAlso RspFrame.MessageID <> CmdFrame.MessageID
                 If RspFrame IsNot Nothing Then
                     Return True
                 End If
